@@ -832,7 +832,7 @@ Public Class frmDateProc
         End If
     End Sub
 
-    Private Sub RadioButton4_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton3.CheckedChanged
+    Private Sub RadioButton4_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton4.CheckedChanged
         If RadioButton4.Checked Then    ' 時刻指定が選択された
             ComboBox1.Enabled = False
             Button5.Enabled = False
@@ -854,7 +854,7 @@ Public Class frmDateProc
         End If
     End Sub
 
-    Private Sub RadioButton6_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton5.CheckedChanged
+    Private Sub RadioButton6_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton6.CheckedChanged
         If RadioButton6.Checked Then    ' オフセットが選択された
             ComboBox2.Enabled = False
             TextBox1.Enabled = True
