@@ -20,6 +20,7 @@ namespace VMSToolLib.Util
 		/// 書き込みメッセージ
 		/// </summary>
 		public const uint PIPE_TYPE_BYTE = 0x00000000;
+		public const uint PIPE_READMODE_BYTE = 0x00000000;
 
 		/// <summary>
 		/// ブロッキング モードでのパイプ操作を行います。
