@@ -248,7 +248,7 @@ namespace VMSToolLib.Sys
 			// called with argwrap false, so they are not quoted twice.
 			this.Argv = new string[]
 			{ "\"" + m_sys.VMSSystemUserRoot + "\"", "\"" + anafilepost + "\"", "\"" + m_sys.VMSMaxWorkMemory + "\"", "\"InternalCallFromNuopt20040203\"" };
-			rcode = RunCommand("\"" + Script + "\"", this.Argv, output, workdir, false, pidfile);
+			rcode = RunCommand(Script, this.Argv, output, workdir, false, pidfile);
 
 			return rcode;
 		}
@@ -311,7 +311,6 @@ namespace VMSToolLib.Sys
 
 			if (argwrap) {
 				argv = Func.DOSQuote(argv);
-				cmdLine = Func.DOSQuote(arg0);
 			}
 
 			string cmdLC = cmdLine.ToLower();
