@@ -140,6 +140,13 @@ namespace Infragistics.Win.UltraWinTabControl
 			}
 		}
 
+		// The designer code ends with ResumeLayout(false), so the selected page is laid out once the control is shown.
+		protected override void OnCreateControl()
+		{
+			base.OnCreateControl();
+			PerformLayout();
+		}
+
 		internal void AddTabButton(UltraTab tab)
 		{
 			tab.m_button.AutoSize = true;
