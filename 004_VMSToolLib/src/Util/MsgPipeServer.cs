@@ -21,6 +21,7 @@ namespace VMSToolLib.Util
         public delegate void MsgPipeServerEventHandler(object sender, MsgPipeServerEventArgs e);
         // デリゲートの定義で指定したシグネチャと一致したメソッドをアタッチすることにより、イベントを購読できるようになる
         public event MsgPipeServerEventHandler PipeError;
+        public event MsgPipeServerEventHandler PipeEvent;
         public IntPtr m_w32pipe;
         protected string m_pipeName = @"\\.\pipe\vmsutil";
 
@@ -81,10 +82,22 @@ namespace VMSToolLib.Util
                 }
 
                 MsgPipe pipeInfo = new MsgPipe(m_w32pipe);
+                pipeInfo.PipeEvent += new MsgPipe.MsgPipeEventHandler(pipeInfo_PipeEvent);
 
                 ThreadStart ts = new ThreadStart(pipeInfo.Start);
                 Thread myThread = new Thread(ts);
                 myThread.Start();
+            }
+        }
+
+        // 受け取ったメッセージを PipeEvent で渡す
+        private void pipeInfo_PipeEvent(object sender, MsgPipeEventArgs e)
+        {
+            MsgPipeServerEventArgs se = new MsgPipeServerEventArgs();
+            se.Message = e.Message;
+            if (PipeEvent != null)
+            {
+                PipeEvent(this, se);
             }
         }
     }
