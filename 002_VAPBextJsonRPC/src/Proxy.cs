@@ -109,6 +109,7 @@ namespace VAP.Bext.JsonRPC
 
                 // open
                 Open();
+                SpinWait.SpinUntil(() => m_websocket.State != WebSocketState.Connecting, 10000); // ハンドシェイク完了まで待つ
                 ShowRequest showRequest = new ShowRequest(m_localIP, m_localPort, activeAppName, ifoFileName, inputFiles);
                 string json_out = Newtonsoft.Json.JsonConvert.SerializeObject(showRequest, Newtonsoft.Json.Formatting.None);
                 if (m_websocket.Handshaked)
@@ -144,6 +145,11 @@ namespace VAP.Bext.JsonRPC
             Call(methodName, args);
         }
 
+        public void Call(string methodName, IList<object> args)
+        {
+            m_websocket.Send(Newtonsoft.Json.JsonConvert.SerializeObject(new { method_name = methodName, method_args = args }));
+        }
+
         private static void Open()
         {
             // ややこしいがここで、Closedのイベントハンドラを登録することで、
@@ -151,7 +157,7 @@ namespace VAP.Bext.JsonRPC
             m_websocket.Closed += (s, e) =>
             {
                 RequestHandler.PrtMessage("GUIに接続できませんでした。VAPを再起動してください。（" + "websocket.Closed" + "）");
-                if (m_websocket != null) { m_websocket.Close(); m_websocket = null; }
+                if (m_websocket != null) { WebSocket websocket = m_websocket; m_websocket = null; websocket.Close(); }
                 RequestHandler.Exit();
             };
 
@@ -167,7 +173,7 @@ namespace VAP.Bext.JsonRPC
 
         public static void Terminate()
         {
-            if (m_websocket != null) { m_websocket.Close(); m_websocket = null; }
+            if (m_websocket != null) { WebSocket websocket = m_websocket; m_websocket = null; websocket.Close(); }
             if (MRES != null) { MRES.Set(); MRES = null; }
         }
     }

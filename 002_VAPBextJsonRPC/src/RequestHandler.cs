@@ -46,7 +46,7 @@ namespace VAP.Bext.JsonRPC
             }
             m_prjBextActiveXObj = prjBextActiveXObj;
             m_server = new RequestHandleServer(this);
-            m_prjBextActiveXClassType = Type.GetTypeFromProgID(PrjBextActiveXName);
+            m_prjBextActiveXClassType = prjBextActiveXObj.GetType();
             if (m_prjBextActiveXClassType == null)
             {
                 throw new ApplicationException("fail to GetTypeFromProgID(" + PrjBextActiveXName + ")");
