@@ -22,12 +22,11 @@ namespace VMSToolLib.Cmd
 		{
 		}
 		/// <summary>
-		/// Writes no files and adds no row numbers. An endrmn of 0 also drops column 0, so this
-		/// reads columns from 1 onward.
+		/// Writes no files and adds no row numbers.
 		/// </summary>
 		public ColumnInfo[] MakeCSVInfo(string incsv)
 		{
-			return MakeCSVInfo(  incsv,  0,  0 , "" , "" ,"",false);
+			return MakeCSVInfo(  incsv,  0,  -1 , "" , "" ,"",false);
 		}
 
 		public void SendStatus(string msg1line)

@@ -56,11 +56,11 @@ namespace VMSToolLib.Sys
 		}
 
 		/// <summary>
-		/// 設定を LoadVMSParam で読んだファイルへ書き戻す
+		/// 設定を LoadVMSParam で読んだファイルへ書き戻す(読んでいなければ保持のみ)
 		/// </summary>
 		public bool SaveVMSParam()
 		{
-			if (m_vmsParamFile == "") return false;
+			if (m_vmsParamFile == "") return true;
 			string[] names = Func.GetFieldNames(GetType(), typeof(string));
 			string[] lines = new string[names.Length];
 			for (int i = 0; i < names.Length; i++)

@@ -523,9 +523,8 @@ namespace VMSToolLib.Util
 			{
 				months = 0;
 			}
-			// The days are counted from the last anniversary, not from the last month boundary.
-			// 2008/3/15 to 2009/2/10 gives years 0, months 10 and days 332.
-			DateTime dateWork = fromDate.AddYears(years);
+			// The days are counted from the last whole month: 2008/3/15 to 2009/2/10 gives 0,10,26.
+			DateTime dateWork = fromDate.AddYears(years).AddMonths(months);
 			TimeSpan span = (TimeSpan)(toDate - dateWork);
 			int days = (int)span.TotalDays;
 			if (bMinus)
@@ -569,7 +568,7 @@ namespace VMSToolLib.Util
 			{
 				lastMonth = 0;
 			}
-			DateTime dateWork = fromDate.AddYears(firstYear);
+			DateTime dateWork = fromDate.AddYears(firstYear).AddMonths(lastMonth);
 			TimeSpan span = (TimeSpan)(toDate - dateWork);
 			int days = (int)span.TotalDays;
 			// The whole years become months here so that only the month total and the days are
@@ -588,7 +587,6 @@ namespace VMSToolLib.Util
 		public string calcPeriodSecondFullWeek(DateTime fromDate, DateTime toDate)
 		{
 			//計算期間（週）
-			TimeSpan span = (TimeSpan)(toDate - fromDate);
 			bool bMinus = false;
 			if (fromDate.CompareTo(toDate) > 0)
 			{
@@ -597,6 +595,7 @@ namespace VMSToolLib.Util
 				fromDate = toDate;
 				toDate = dayTemp;
 			}
+			TimeSpan span = (TimeSpan)(toDate - fromDate);
 			if (bMinus)
 			{
 				long minusWeeks = -((long)span.TotalDays / 7L);
