@@ -1640,12 +1640,12 @@ namespace VMSToolLib {
 			// pos is zero-based in cis, so pos-1 assumes the split's first column is offset by one
 			// entry. For pos 0 this gives -1, which blocks the split below.
 			int firstcolumn = pos-1;// firstcolumn is base0
-			param["FirstColumn"]= firstcolumn.ToString();
+			param["FirstColumn"]= (firstcolumn+1).ToString();
 			param["SplitAll"]	= allf;
 			if (target.Attr!="" && target.Origin!="1") {
 				param["InputFile"]	= Util.Func.ToVMSPath(chkcolvdtfullfile);
 				firstcolumn = 0;  // firstcolumn is base0
-				param["FirstColumn"]= firstcolumn.ToString();
+				param["FirstColumn"]= (firstcolumn+1).ToString();
 				param["SplitAll"]	= "0";
 			}
 			int retcode =0; 

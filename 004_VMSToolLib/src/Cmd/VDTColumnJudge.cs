@@ -235,8 +235,8 @@ namespace VMSToolLib.Cmd
 						sw.WriteLine("Row,Column,LastWriteTime");
 
 						//書き出す
-						sw.WriteLine(NC.ToString()+","
-									+NL.ToString()+","
+						sw.WriteLine(NL.ToString()+","
+									+NC.ToString()+","
 									+inv_fileinfo.LastWriteTime);
 					} 
 					catch (Exception)
@@ -259,7 +259,7 @@ namespace VMSToolLib.Cmd
 				iinfo.Delimiter=Func.FStrEncode(",");
 				iinfo.TitleRowExist="1";
 				iinfo.TitleRowUse="1";
-				iinfo.ContentsLength=NC.ToString();
+				iinfo.ContentsLength=NL.ToString();
 
 				if (outiinfocsv!=""&&outiinfocsv!=null)
 				{
