@@ -188,6 +188,7 @@ namespace CallMakeTreeDll
         public string getJsonTreeModel()
         {
             string json = "";
+            makeModel2JSON();
             JsonTree jt = jsonTree;
 
             try
