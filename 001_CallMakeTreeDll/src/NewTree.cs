@@ -1234,7 +1234,7 @@ namespace CallMakeTreeDll
             dllArgs.strArg1 = treeParam.smyFileName;
             dllArgs.strArg2 = "";
 
-            errMsg = callExe.startDllRuning(dllRunNode, ref dllResult, ref dllArgs);
+            errMsg += callExe.startDllRuning(dllRunNode, ref dllResult, ref dllArgs);
 
             if (dllRunNode == null)
             {

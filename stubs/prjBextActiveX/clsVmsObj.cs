@@ -129,7 +129,7 @@ namespace prjBextActiveX
 			return true;
 		}
 
-		public object getDllRunNode()
+		public virtual object getDllRunNode()
 		{
 			// The host creates a new run node by its class name, as it would by ProgID.
 			return Activator.CreateInstance(Type.GetType("VMSDLLNode.vmsNodeRun, VMSDLLNode", true));
