@@ -25,7 +25,7 @@ namespace TreeHost
             clsVmsObj vms = new clsVmsObj(table, workDir);
             clsCallMakeTreeDll node = new clsCallMakeTreeDll();
             node.initSet(vms);
-            Console.WriteLine("initSet: " + string.Join(", ", vms.ioInfo));
+            Console.WriteLine("initSet: in " + string.Join(",", (string[])vms.ioInfo[1]) + ", out " + string.Join(",", (string[])vms.ioInfo[4]) + ", " + vms.ioInfo[6]);
             Console.WriteLine("loadObject: " + node.loadObject(vms));
             Console.WriteLine("operation(1): " + string.Join(", ", node.operation(new object[] { 1 })));
             Console.WriteLine("operation(5, 0): " + string.Join(", ", node.operation(new object[] { 5, 0 })));
