@@ -25,8 +25,8 @@ namespace VMSToolLib.Tests
 		{
 		}
 
-		// A fresh session on a VDT input.
-		static VMSToolSystem Session()
+		// A fresh session on a VDT input (the stand-ins' format, stubs/VDT.md).
+		internal static VMSToolSystem Session(string input)
 		{
 			string here = AppDomain.CurrentDomain.BaseDirectory;
 			string work = TestDir.Make();
@@ -40,7 +40,7 @@ namespace VMSToolLib.Tests
 			sys.VMSToolIfoFile = TestDir.Write(work, "t.ifo", "ifo");
 			sys.VMSToolVisualDataFile = "";
 			sys.VMSToolInputVdtFile = Path.Combine(work, "input.vdt");
-			File.WriteAllText(sys.VMSToolInputVdtFile, Input);
+			File.WriteAllText(sys.VMSToolInputVdtFile, input);
 			Assert.True(sys.LoadVMSParam(TestDir.Write(work, "vms.txt", "VMSToolStartNode=node0001")));
 			Assert.Equal(0, VMSToolAPIX.VMSCOMInitialize(sys, false));
 			return sys;
@@ -69,7 +69,7 @@ namespace VMSToolLib.Tests
 		[Fact]
 		public void InputAnalyzeVdtWritesColumnInfoAndSplitsEveryColumn()
 		{
-			VMSToolSystem sys = Session();
+			VMSToolSystem sys = Session(Input);
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, this, out fcol));
 			// 店舗 has the fewest distinct strings (3): ColumnInfo row 1.
@@ -91,7 +91,7 @@ namespace VMSToolLib.Tests
 		[Fact]
 		public void SetupVdtJudgesEachColumnFromItsSplit()
 		{
-			VMSToolSystem sys = Session();
+			VMSToolSystem sys = Session(Input);
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, this, out fcol));
 			Assert.Equal(0, VMSToolAPIX.SetupVDTAll(sys, this));
@@ -114,7 +114,7 @@ namespace VMSToolLib.Tests
 		[Fact]
 		public void StartupVdtRecordsTheInputOnlyWhenItChanged()
 		{
-			VMSToolSystem sys = Session();
+			VMSToolSystem sys = Session(Input);
 			bool update;
 			Assert.Equal(0, VMSToolAPIX.VMSStartupVDT(sys, this, out update));
 			Assert.True(update);
@@ -133,7 +133,7 @@ namespace VMSToolLib.Tests
 		[Fact]
 		public void ControllerLoadsVdtColumnsAndCombinesThem()
 		{
-			VMSToolSystem sys = Session();
+			VMSToolSystem sys = Session(Input);
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, this, out fcol));
 			Assert.Equal(0, VMSToolAPIX.SetupVDTAll(sys, this));
