@@ -79,6 +79,7 @@ int ConnectNamedPipe(long pipe, void *overlapped)
 		fail();
 		for (i = 0; i < 16; i++) {
 			if (listeners[i].fd > 0 && same_socket(listeners[i].fd, pipe)) {
+				unlink(listeners[i].path);
 				close(listeners[i].fd);
 				listeners[i].fd = 0;
 			}
