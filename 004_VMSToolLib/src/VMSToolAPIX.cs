@@ -1777,9 +1777,7 @@ namespace VMSToolLib {
 			string node   = sys.VMSToolStartNode;
 			string outdir = System.IO.Path.Combine(prjdir,node);
 			string vmssplit = Path.Combine(outdir,@"VMSSplit");
-			// The column name is used raw here but encoded elsewhere, so names that encoding would
-			// change cannot find their file.
-			string inf = "input-"+coln+".vdt";
+			string inf = "input-"+Util.Func.FStrEncode(coln)+".vdt";
 			string inp = Path.Combine(vmssplit,inf);
 			FileInfo inpinfo = new FileInfo(inp);
 			if (!inpinfo.Exists) {
@@ -1840,7 +1838,7 @@ namespace VMSToolLib {
 			string node   = sys.VMSToolStartNode;
 			string outdir = System.IO.Path.Combine(prjdir,node);
 			string vmssplit = Path.Combine(outdir,@"VMSSplit");
-			string inf = "input-"+coln+".vdt";
+			string inf = "input-"+Util.Func.FStrEncode(coln)+".vdt";
 			string inp = Path.Combine(vmssplit,inf);
 			FileInfo inpinfo = new FileInfo(inp);
 			if (!inpinfo.Exists) {
@@ -1889,7 +1887,7 @@ namespace VMSToolLib {
 			string node   = sys.VMSToolStartNode;
 			string outdir = System.IO.Path.Combine(prjdir,node);
 			string vmssplit = Path.Combine(outdir,@"VMSSplit");
-			string inf = "input-"+coln+".vdt";
+			string inf = "input-"+Util.Func.FStrEncode(coln)+".vdt";
 			string inp = Path.Combine(vmssplit,inf);
 			FileInfo inpinfo = new FileInfo(inp);
 			if (!inpinfo.Exists) {
@@ -1983,7 +1981,7 @@ namespace VMSToolLib {
 				for(i_filter_cond=0; i_filter_cond<n_filter_cond; i_filter_cond++) {
 					string[] checkstrs = Util.Func.MakeCTOFilter1Column(colns[i_filter_cond],valss[i_filter_cond],true,ftypes[i_filter_cond]);
 					for(checkj=0; checkj<2; checkj++) {
-						tmpfile = Path.Combine(vms_filter_dir,fnames[checkj]+".vdt");
+						tmpfile = Path.Combine(vms_filter_dir,checkstrs[checkj]+".vdt");
 						checkinfo = new FileInfo(tmpfile);
 						if (!checkinfo.Exists) {
 							return (3);
@@ -2001,7 +1999,7 @@ namespace VMSToolLib {
 				for(i_filter_cond=0; i_filter_cond<n_filter_cond; i_filter_cond++) {
 					string[] checkstrs = Util.Func.MakeCTOFilter1Column(colns[i_filter_cond],valss[i_filter_cond],true,ftypes[i_filter_cond]);
 					for(checkj=0; checkj<2; checkj++) {
-						tmpfile = Path.Combine(vms_filter_dir,fnames[checkj]+".vdt");
+						tmpfile = Path.Combine(vms_filter_dir,checkstrs[checkj]+".vdt");
 						checkinfo = new FileInfo(tmpfile);
 						if (!checkinfo.Exists) {
 							return (3);

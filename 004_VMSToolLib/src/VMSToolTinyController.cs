@@ -405,8 +405,14 @@ namespace VMSToolLib
                 return flag;
             }
             resulth["OutputCSVLabelFile"] = this.outlabel;
-            // The row/column count is read from outcsv, which this method does not write. So it
-            // reflects whatever an earlier ReloadCSV left there.
+            hashtable = new Hashtable();
+            hashtable["InputVdtFile"] = Func.ToVMSPath(str2);
+            hashtable["OutputCsvFile"] = Func.ToVMSPath(this.outcsv);
+            hashtable["OutputCsvTypeFile"] = "";
+            if (VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Vdt2Csv", hashtable) != 0)
+            {
+                return false;
+            }
             flag = this.GetRowColumn(this.outcsv, this.outrowcol);
             resulth["OutputCSVRowColumnFile"] = this.outrowcol;
             return flag;
@@ -1333,20 +1339,19 @@ namespace VMSToolLib
                 resulth["OutputYTotalLabel"] = str38;
                 if ((gi != 4) && (gi != 5))
                 {
-                    // These rows use the property name "Enable", while others use "Enabled".
-                    this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enable", true, false);
+                    this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enabled", true, false);
                 }
                 else
                 {
-                    this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enable", false, false);
+                    this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enabled", false, false);
                 }
                 if (((((xrci >= 0) && (result3 != null)) && (result3.RecommendCount > 0)) && (gi != 4)) && (gi != 5))
                 {
-                    this.SetToolBarButtonBoolProp("YCountToolBar", "[0]", "Enable", true, false);
+                    this.SetToolBarButtonBoolProp("YCountToolBar", "[0]", "Enabled", true, false);
                 }
                 else
                 {
-                    this.SetToolBarButtonBoolProp("YCountToolBar", "[0]", "Enable", false, false);
+                    this.SetToolBarButtonBoolProp("YCountToolBar", "[0]", "Enabled", false, false);
                 }
                 string pat = "";
                 string[] sonotaNames = null;
