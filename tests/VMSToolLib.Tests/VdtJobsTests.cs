@@ -105,9 +105,9 @@ namespace VMSToolLib.Tests
 			Assert.Equal(0, VMSToolAPIX.SetupVDT(sys, "売上", "0", this));
 			Assert.Equal(new[] { "売上", "2", "120", "45", "120", "80", "15" }, VdtLines(Node(sys, "VMSSplit", "input-売上.vdt")));
 			// A date sub-column comes from the date column's split.
-			ColumnInfo month = ColumnInfos(sys).First(ci => ci.Attr == "日付" && ci.Origin != "1");
-			Assert.Equal(0, VMSToolAPIX.SetupVDT(sys, month.ColName, "0", this));
-			Assert.True(File.Exists(Node(sys, "VMSSplit", "input-" + month.ColFileName + ".vdt")));
+			Assert.Equal(0, VMSToolAPIX.SetupVDT(sys, "日付.年", "0", this));
+			Assert.Equal(new[] { "日付.年", "1", "2009", "2009", "2009", "2009", "2009" }, VdtLines(Node(sys, "VMSSplit", "input-日付.年.vdt")));
+			Assert.Equal("1", Column(sys, "日付.年").Count);
 			Assert.Equal(3, VMSToolAPIX.SetupVDT(sys, "no such column", "0", this));
 		}
 
