@@ -10,9 +10,9 @@ using VMSToolLib.Util;
 namespace ToolHost
 {
 	/// <summary>
-	/// The host's part for VMSToolLib on a CSV table: session start, column analysis, a bar graph's
-	/// tally of one column and a cross table of two, the column panel, the final script and the
-	/// session end. Usage: ToolHost.exe [table.csv [X column [Y column]]]
+	/// The host's part for VMSToolLib on a CSV table or a data sheet: session start, column analysis,
+	/// a bar graph's tally of one column and a cross table of two, the column panel, the final script
+	/// and the session end. Usage: ToolHost.exe [table.csv or table.vdt [X column [Y column]]]
 	/// </summary>
 	class Program
 	{
@@ -20,6 +20,8 @@ namespace ToolHost
 		{
 			string here = AppDomain.CurrentDomain.BaseDirectory;
 			string table = Path.GetFullPath(args.Length > 0 ? args[0] : Path.Combine(here, "sample.csv"));
+			// A data sheet (.vdt, stubs/VDT.md) is analysed through the VDT jobs.
+			bool vdt = table.EndsWith(".vdt");
 			string work = Path.Combine(Path.GetTempPath(), "ToolHost");
 			Directory.CreateDirectory(work);
 
@@ -30,15 +32,20 @@ namespace ToolHost
 			sys.VMSToolProjectDirectory = Path.Combine(work, "vmstool");
 			sys.VMSToolInfoDirectory = Path.Combine(sys.VMSToolProjectDirectory, "info");
 			sys.VMSToolIfoFile = Path.Combine(work, "result.ifo");
-			sys.VMSToolInputVdtFile = Path.Combine(work, "input.vdt");
+			sys.VMSToolInputVdtFile = vdt ? table : Path.Combine(work, "input.vdt");
 			File.WriteAllText(sys.VMSToolIfoFile, table + "\n");
 
 			Check("VMSCOMInitialize", VMSToolAPIX.VMSCOMInitialize(sys, true));
 			string outdir = Path.Combine(sys.VMSToolProjectDirectory, sys.VMSToolStartNode);
-			File.Copy(table, Path.Combine(outdir, "input.csv"), true);
-			Check("VMSInputAnalyze1", VMSToolAPIX.VMSInputAnalyze1(sys));
-
 			VMSToolTinyController vtc = new VMSToolTinyController();
+			if (vdt) {
+				int fcol;
+				Check("VMSInputAnalyzeVDT1", VMSToolAPIX.VMSInputAnalyzeVDT1(sys, vtc, out fcol));
+				Check("SetupVDTAll", VMSToolAPIX.SetupVDTAll(sys, vtc));
+			} else {
+				File.Copy(table, Path.Combine(outdir, "input.csv"), true);
+				Check("VMSInputAnalyze1", VMSToolAPIX.VMSInputAnalyze1(sys));
+			}
 			vtc.sys = sys;
 			vtc.prjdir = sys.VMSToolProjectDirectory;
 			vtc.node = sys.VMSToolStartNode;
@@ -52,7 +59,7 @@ namespace ToolHost
 
 			string x = args.Length > 1 ? args[1] : vtc.AnaDataColumns[1].ColName;
 			string y = args.Length > 2 ? args[2] : vtc.AnaDataColumns[2].ColName;
-			Check("LoadInput", vtc.LoadInput(x, y));
+			Check("LoadInput", vdt ? vtc.LoadInputVDT(x, y) : vtc.LoadInput(x, y));
 			MakeData(vtc, "bar", x, "");
 			MakeData(vtc, "bar", x, y);
 			Check("MakeOutColInfo", vtc.MakeOutColInfo("input", "graph") ? 0 : 1);
@@ -61,7 +68,7 @@ namespace ToolHost
 			Hashtable conv = new Hashtable();
 			conv["InputCsvFile"] = Func.ToVMSPath(table);
 			conv["OutputVdtFile"] = Func.ToVMSPath(sys.VMSToolInputVdtFile);
-			Check("CallVMS Csv2Vdt2", VMSToolAPIX.CallVMS(sys, "Csv2Vdt2", conv));
+			if (!vdt) Check("CallVMS Csv2Vdt2", VMSToolAPIX.CallVMS(sys, "Csv2Vdt2", conv));
 			File.WriteAllLines(Path.Combine(sys.VMSToolInfoDirectory, "vmsoutput.txt"),
 				new string[] { sys.VMSToolInputVdtFile, vtc.useddata });
 			string final = VMSToolAPIX.VMSFinalScript(sys);
