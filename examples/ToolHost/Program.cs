@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.IO;
+using System.Linq;
 using System.Text;
 using VMSToolLib;
 using VMSToolLib.Param;
@@ -12,13 +13,16 @@ namespace ToolHost
 	/// <summary>
 	/// The host's part for VMSToolLib on a CSV table or a data sheet: session start, column analysis,
 	/// a bar graph's tally of one column and a cross table of two, the column panel, the final script
-	/// and the session end. Usage: ToolHost.exe [table.csv or table.vdt [X column [Y column]]]
+	/// and the session end. Usage: ToolHost.exe [--dialog] [table.csv or table.vdt [X column [Y column]]]
+	/// --dialog (on a .vdt) opens the sort and fill-in dialog on X and tallies X again after it.
 	/// </summary>
 	class Program
 	{
 		static int Main(string[] args)
 		{
 			string here = AppDomain.CurrentDomain.BaseDirectory;
+			bool dialog = args.Length > 0 && args[0] == "--dialog";
+			if (dialog) args = args.Skip(1).ToArray();
 			string table = Path.GetFullPath(args.Length > 0 ? args[0] : Path.Combine(here, "sample.csv"));
 			// A data sheet (.vdt, stubs/VDT.md) is analysed through the VDT jobs.
 			bool vdt = table.EndsWith(".vdt");
@@ -62,6 +66,10 @@ namespace ToolHost
 			Check("LoadInput", vdt ? vtc.LoadInputVDT(x, y) : vtc.LoadInput(x, y));
 			MakeData(vtc, "bar", x, "");
 			MakeData(vtc, "bar", x, y);
+			if (dialog) {
+				Check("SortCompToolBar_ButtonClick " + x, SortCompDialog.Open(vtc, x));
+				MakeData(vtc, "bar", x, "");
+			}
 			Check("MakeOutColInfo", vtc.MakeOutColInfo("input", "graph") ? 0 : 1);
 
 			// The host keeps its input as a data sheet and records what the graph used.
