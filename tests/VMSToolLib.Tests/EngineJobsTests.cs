@@ -24,21 +24,10 @@ namespace VMSToolLib.Tests
 			return lines;
 		}
 
-		// A fresh session as the host starts one: project under the work folder, input.csv in the node folder.
+		// A fresh session (VdtJobsTests.Session) with the table as input.csv in the node folder.
 		static VMSToolSystem Session(int rows)
 		{
-			string here = AppDomain.CurrentDomain.BaseDirectory;
-			string work = TestDir.Make();
-			VMSToolSystem sys = VMSToolSystem.GetVMSToolSystem();
-			sys.VMSToolLib = here;
-			sys.VMSSystemCmd = here;
-			sys.VMSToolWorkDirectory = work;
-			sys.VMSToolProjectDirectory = Path.Combine(work, "vmstool");
-			sys.VMSToolInfoDirectory = Path.Combine(sys.VMSToolProjectDirectory, "info");
-			sys.VMSToolIfoFile = TestDir.Write(work, "t.ifo", "ifo");
-			sys.VMSToolInputVdtFile = Path.Combine(work, "input.vdt");
-			sys.VMSToolVisualDataFile = "";
-			Assert.Equal(0, VMSToolAPIX.VMSCOMInitialize(sys, false));
+			VMSToolSystem sys = VdtJobsTests.Session("");
 			TestDir.Write(Node(sys), "input.csv", Table(rows));
 			return sys;
 		}
