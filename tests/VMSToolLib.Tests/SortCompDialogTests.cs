@@ -24,21 +24,7 @@ namespace VMSToolLib.Tests
 
 		static VMSToolTinyController Controller()
 		{
-			string here = AppDomain.CurrentDomain.BaseDirectory;
-			string work = TestDir.Make();
-			VMSToolSystem sys = VMSToolSystem.GetVMSToolSystem();
-			sys.VMSToolLib = here;
-			sys.VMSSystemCmd = here;
-			sys.VMSSystemUserRoot = work;
-			sys.VMSToolWorkDirectory = work;
-			sys.VMSToolProjectDirectory = Path.Combine(work, "vmstool");
-			sys.VMSToolInfoDirectory = Path.Combine(sys.VMSToolProjectDirectory, "info");
-			sys.VMSToolIfoFile = TestDir.Write(work, "t.ifo", "ifo");
-			sys.VMSToolVisualDataFile = "";
-			sys.VMSToolInputVdtFile = Path.Combine(work, "input.vdt");
-			File.WriteAllText(sys.VMSToolInputVdtFile, Input);
-			Assert.True(sys.LoadVMSParam(TestDir.Write(work, "vms.txt", "VMSToolStartNode=node0001")));
-			Assert.Equal(0, VMSToolAPIX.VMSCOMInitialize(sys, false));
+			VMSToolSystem sys = VdtJobsTests.Session(Input);
 			VMSToolTinyController vtc = new VMSToolTinyController();
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, vtc, out fcol));
