@@ -1,6 +1,5 @@
 // Stand-in for SuperWebSocket's server: a small RFC 6455 WebSocket server over TcpListener, with only the members the bridge calls.
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
@@ -14,7 +13,6 @@ namespace SuperWebSocket
 	public class WebSocketServer
 	{
 		private TcpListener m_listener;
-		private readonly List<WebSocketSession> m_sessions = new List<WebSocketSession>();
 
 		public ServerState State { get; private set; }
 		public event SessionHandler<WebSocketSession, string> NewMessageReceived;
@@ -36,30 +34,31 @@ namespace SuperWebSocket
 			return true;
 		}
 
+		// stops accepting; the sessions end with their clients or the process
 		public void Stop()
 		{
 			State = ServerState.NotStarted;
-			m_listener.Stop();
-			lock (m_sessions) { foreach (WebSocketSession session in m_sessions.ToArray()) session.Close(); }
 		}
 
 		private void Accept()
 		{
 			while (State == ServerState.Running)
 			{
+				// no blocking accept, no lock, and the listener is closed on this thread: under Mono, Stop called
+				// while the process exits could otherwise wait on a thread that the exit has suspended
 				TcpClient client;
-				try { client = m_listener.AcceptTcpClient(); }
-				catch (Exception) { return; } // stopped
+				try { client = m_listener.Pending() ? m_listener.AcceptTcpClient() : null; }
+				catch (Exception) { break; }
+				if (client == null) { Thread.Sleep(10); continue; }
 				WebSocketSession session = new WebSocketSession(client);
-				lock (m_sessions) m_sessions.Add(session);
 				new Thread(() => Serve(session)) { IsBackground = true }.Start();
 			}
+			m_listener.Stop();
 		}
 
 		private void Serve(WebSocketSession session)
 		{
 			CloseReason reason = session.Run(message => NewMessageReceived?.Invoke(session, message));
-			lock (m_sessions) m_sessions.Remove(session);
 			SessionClosed?.Invoke(session, reason);
 		}
 	}
