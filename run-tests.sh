@@ -17,7 +17,7 @@ done
 [ ${#dlls[@]} -gt 0 ] || { echo "no test project"; exit 1; }
 runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 rm -f results.xml
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "${dlls[@]}" -parallel none -noshadow -xml results.xml
+timeout 1500 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "${dlls[@]}" -parallel none -noshadow -xml results.xml
 rc=$?
 python3 - <<'PY' || rc=1
 import sys, xml.etree.ElementTree as ET
