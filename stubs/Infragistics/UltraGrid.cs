@@ -43,7 +43,7 @@ namespace Infragistics.Win.UltraWinGrid
 				List<UltraGridColumn> columns = new List<UltraGridColumn>();
 				foreach(DataColumn dc in table.Columns)
 				{
-					columns.Add(new UltraGridColumn(dc.ColumnName));
+					columns.Add(new UltraGridColumn());
 				}
 				bands.Add(new UltraGridBand(new ColumnsCollection(columns)));
 				foreach(DataRow dr in table.Rows)
@@ -70,12 +70,6 @@ namespace Infragistics.Win.UltraWinGrid
 
 	public class UltraGridColumn
 	{
-		internal UltraGridColumn(string key)
-		{
-			Key = key;
-		}
-
-		public string Key { get; private set; }
 		public bool Hidden { get; set; }
 	}
 
@@ -163,7 +157,6 @@ namespace Infragistics.Win.UltraWinGrid
 		public object Value
 		{
 			get { return m_row[m_key]; }
-			set { m_row[m_key] = value; }
 		}
 	}
 }

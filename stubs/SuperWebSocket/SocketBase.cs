@@ -6,9 +6,7 @@ namespace SuperSocket.SocketBase
 	public enum CloseReason
 	{
 		ServerClosing,
-		ClientClosing,
-		ServerShutdown,
-		SocketError
+		ClientClosing
 	}
 
 	public enum ServerState

@@ -9,8 +9,6 @@ typedef struct {
 	double *num;		/* int/dbl values, or the string's index into hash */
 	char **hash;		/* distinct strings in order of first appearance */
 	int nhash, hcap;
-	int *slot;		/* open-addressing table of hash indices + 1 */
-	int nslot;
 	char *attr; int attrlen;	/* the string table, comma-separated, cp932 */
 } Column;
 
@@ -41,34 +39,17 @@ static char *to_cp932(const char *s, int *outlen)
 	return out;
 }
 
-static unsigned strhash(const char *s)
-{
-	unsigned h = 2166136261u;
-	while (*s) h = (h ^ (unsigned char)*s++) * 16777619u;
-	return h;
-}
-
+/* the index of s among the column's distinct strings, added if new */
 static int hash_index(Column *c, const char *s)
 {
-	unsigned i;
-	if (c->nhash * 2 >= c->nslot) {
-		int k;
-		free(c->slot);
-		c->nslot = c->nslot ? c->nslot * 2 : 64;
-		c->slot = calloc(c->nslot, sizeof(int));
-		for (k = 0; k < c->nhash; k++) {
-			for (i = strhash(c->hash[k]) & (c->nslot - 1); c->slot[i]; i = (i + 1) & (c->nslot - 1));
-			c->slot[i] = k + 1;
-		}
-	}
-	for (i = strhash(s) & (c->nslot - 1); c->slot[i]; i = (i + 1) & (c->nslot - 1))
-		if (strcmp(c->hash[c->slot[i] - 1], s) == 0) return c->slot[i] - 1;
+	int k;
+	for (k = 0; k < c->nhash; k++)
+		if (strcmp(c->hash[k], s) == 0) return k;
 	if (c->nhash == c->hcap) {
 		c->hcap = c->hcap ? c->hcap * 2 : 16;
 		c->hash = realloc(c->hash, c->hcap * sizeof(char *));
 	}
 	c->hash[c->nhash] = strdup(s);
-	c->slot[i] = c->nhash + 1;
 	return c->nhash++;
 }
 
@@ -88,7 +69,7 @@ static void sheet_free(Sheet *s)
 	for (c = 0; c < s->nc; c++) {
 		Column *col = &s->cols[c];
 		for (k = 0; k < col->nhash; k++) free(col->hash[k]);
-		free(col->hash); free(col->slot); free(col->num); free(col->attr);
+		free(col->hash); free(col->num); free(col->attr);
 	}
 	free(s->cols); free(s->title);
 	memset(s, 0, sizeof(Sheet));
