@@ -64,11 +64,11 @@ namespace ToolHost
 			string x = args.Length > 1 ? args[1] : vtc.AnaDataColumns[1].ColName;
 			string y = args.Length > 2 ? args[2] : vtc.AnaDataColumns[2].ColName;
 			Check("LoadInput", vdt ? vtc.LoadInputVDT(x, y) : vtc.LoadInput(x, y));
-			MakeData(vtc, "bar", x, "");
-			MakeData(vtc, "bar", x, y);
+			MakeData(vtc, x, "");
+			MakeData(vtc, x, y);
 			if (dialog) {
 				Check("SortCompToolBar_ButtonClick " + x, SortCompDialog.Open(vtc, x));
-				MakeData(vtc, "bar", x, "");
+				MakeData(vtc, x, "");
 			}
 			Check("MakeOutColInfo", vtc.MakeOutColInfo("input", "graph") ? 0 : 1);
 
@@ -88,16 +88,16 @@ namespace ToolHost
 			return 0;
 		}
 
-		static void MakeData(VMSToolTinyController vtc, string graph, string x, string y)
+		static void MakeData(VMSToolTinyController vtc, string x, string y)
 		{
 			Hashtable cmdinfo = new Hashtable();
 			Hashtable resulth = new Hashtable();
 			cmdinfo["SumupX"] = x;
 			cmdinfo["SumupY"] = y;
-			cmdinfo["GraphType"] = graph;
+			cmdinfo["GraphType"] = "bar";
 			cmdinfo["MakeInput"] = "1";
 			vtc.MakeData(cmdinfo, resulth);
-			Check("MakeData " + graph + " " + x + (y != "" ? " x " + y : ""), int.Parse((string)resulth["Return"]));
+			Check("MakeData bar " + x + (y != "" ? " x " + y : ""), int.Parse((string)resulth["Return"]));
 			Console.Write(File.ReadAllText((string)resulth["OutputCSVFile"], Encoding.Default));
 		}
 

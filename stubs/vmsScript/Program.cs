@@ -152,7 +152,10 @@ namespace vmsScript {
 				Table t = Table.Read(Full(Get("Input1File")));
 				string[] from = Table.Read(Full(Get("FromGroupFile"))).Column(0);
 				string[] to = Table.Read(Full(Get("ToGroupFile"))).Column(0);
-				string[] vals = t.Column(0).Select(v => Array.IndexOf(from, v) >= 0 && Array.IndexOf(from, v) < to.Length ? to[Array.IndexOf(from, v)] : v).ToArray();
+				string[] vals = t.Column(0).Select(v => {
+					int k = Array.IndexOf(from, v);
+					return k >= 0 && k < to.Length ? to[k] : v;
+				}).ToArray();
 				Table.Column(t.Titles[0], 1, vals).WriteVdt(Full(Get("OutputFile")));
 				return 0;
 			}
