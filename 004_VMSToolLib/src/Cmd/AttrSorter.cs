@@ -132,28 +132,18 @@ namespace VMSToolLib.Cmd
 
 		/// <summary>
 		/// 属性値 attrs を並び order に照らす。
-		/// [0]attrs [1]order [2]order にある attrs(order 順) [3]order の後に order にない attrs
-		/// [4]order にない attrs [5]attrs にない order [6][4]の個数
+		/// [3]order の後に order にない attrs [6]order にない attrs の個数(他は使われないので空)
 		/// </summary>
 		public string[] SortAttr(string attrs, string order)
 		{
-			string[] a = attrs.Split(',');
 			string[] o = order.Split(',');
-			Hashtable ha = new Hashtable();
 			Hashtable ho = new Hashtable();
-			foreach(string s in a){ ha[s] = s; }
 			foreach(string s in o){ ho[s] = s; }
-			ArrayList found = new ArrayList();
-			ArrayList unused = new ArrayList();
 			ArrayList all = new ArrayList(o);
-			ArrayList missing = new ArrayList();
-			foreach(string s in o){ (ha.ContainsKey(s) ? found : unused).Add(s); }
-			foreach(string s in a){
-				if(!ho.ContainsKey(s)){ missing.Add(s); all.Add(s); }
+			foreach(string s in attrs.Split(',')){
+				if(!ho.ContainsKey(s)){ all.Add(s); }
 			}
-			return new string[]{
-				attrs, order, Join(found), Join(all), Join(missing), Join(unused), missing.Count.ToString()
-			};
+			return new string[]{ "", "", "", Join(all), "", "", (all.Count - o.Length).ToString() };
 		}
 
 		protected static string Join(ArrayList al)
@@ -165,8 +155,7 @@ namespace VMSToolLib.Cmd
 		/// 数値を1つ含む文字列(例 第07回)を数値順に並べ、接頭語・接尾語・刻みを求め補完する。
 		/// prefix,suffix,format は "" なら sai から、sai も無ければ値から求める。
 		/// 認識できなければ [0] が null。[15] が "" なら採用、そうでなければ不採用の理由。
-		/// [0]数値順の値 [1]～[5]補完種別ごとの並び [6]接頭語 [7]接尾語 [8]最小 [9]最大 [10]刻み
-		/// [11]数値書式 [12]補完の最小 [13]補完の最大 [14]値の個数。
+		/// [0]数値順の値 [1]～[5]補完種別ごとの並び [6]接頭語 [7]接尾語 [10]刻み [11]数値書式。
 		/// asr があり採用なら asr に結果を入れる。
 		/// </summary>
 		public string[] SortInt(string attrs, SortAttrIntInfo sai, AttrSortResult asr, string prefix, string suffix, string format)
@@ -217,13 +206,8 @@ namespace VMSToolLib.Cmd
 			fa[0] = string.Join(",", vals);
 			fa[6] = prefix;
 			fa[7] = suffix;
-			fa[8] = nums[0].ToString();
-			fa[9] = nums[n - 1].ToString();
 			fa[10] = step.ToString();
 			fa[11] = format;
-			fa[12] = min.ToString();
-			fa[13] = max.ToString();
-			fa[14] = n.ToString();
 			if(((long)max - min) / step > 10000){ fa[15] = "補完範囲が広すぎます"; }
 			if(fa[15] != ""){ return fa; }
 			// 刻みの値と実在の値を数値順に合わせた並び(実在の値は元の表記)
@@ -257,13 +241,10 @@ namespace VMSToolLib.Cmd
 		/// </summary>
 		public string[] SortByCount(string[] lines, bool sonota, bool muchOrder)
 		{
-			if(lines == null){ return null; }
-			if(lines.Length < 1){ return new string[0]; }
-			string[] rows = new string[lines.Length - 1];
-			Array.Copy(lines, 1, rows, 0, rows.Length);
-			Array.Sort(rows, new AttrComparer(muchOrder, sonota));
-			for(int i = 0; i < rows.Length; i++){ rows[i] = rows[i].Split(',')[0]; }
-			return rows;
+			if(lines == null || lines.Length < 1){ return Func.PickupCSVColumn(lines, 0); }
+			string[] rows = (string[])lines.Clone();
+			Array.Sort(rows, 1, rows.Length - 1, new AttrComparer(muchOrder, sonota));
+			return Func.PickupCSVColumn(rows, 0);
 		}
 
 		/// <summary>

@@ -1,4 +1,3 @@
-using System;
 using VMSToolLib.Util;
 
 namespace VMSToolLib.Param
