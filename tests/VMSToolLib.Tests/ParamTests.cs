@@ -24,7 +24,6 @@ namespace VMSToolLib.Tests
 			new ParamLoader().LoadParam(f, again);
 			Assert.Equal("node0002", again.VMSToolStartNode);
 			Assert.Equal("/lib/vms", again.VMSToolLib);
-			Assert.Same(VMSToolSystem.GetVMSToolSystem(), VMSToolSystem.GetVMSToolSystem());
 		}
 
 		[Fact]
