@@ -49,7 +49,7 @@ namespace VMSToolLib.Tests
 			return Path.Combine(Node(sys), "VMSSplit", file);
 		}
 
-		static VMSToolTinyController Controller(VMSToolSystem sys)
+		internal static VMSToolTinyController Controller(VMSToolSystem sys)
 		{
 			VMSToolTinyController vtc = new VMSToolTinyController();
 			vtc.sys = sys;

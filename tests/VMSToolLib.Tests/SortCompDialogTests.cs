@@ -29,13 +29,7 @@ namespace VMSToolLib.Tests
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, vtc, out fcol));
 			Assert.Equal(0, VMSToolAPIX.SetupVDTAll(sys, vtc));
-			vtc.sys = sys;
-			vtc.prjdir = sys.VMSToolProjectDirectory;
-			vtc.node = sys.VMSToolStartNode;
-			vtc.infodir = sys.VMSToolInfoDirectory;
-			Assert.Equal(0, vtc.InitializeSystem());
-			Assert.Equal(0, vtc.Startup());
-			return vtc;
+			return EngineJobsTests.Controller(sys);
 		}
 
 		// Opens the dialog on column x; act runs while it is shown, then the dialog is closed.

@@ -137,13 +137,7 @@ namespace VMSToolLib.Tests
 			int fcol;
 			Assert.Equal(0, VMSToolAPIX.VMSInputAnalyzeVDT1(sys, this, out fcol));
 			Assert.Equal(0, VMSToolAPIX.SetupVDTAll(sys, this));
-			VMSToolTinyController vtc = new VMSToolTinyController();
-			vtc.sys = sys;
-			vtc.prjdir = sys.VMSToolProjectDirectory;
-			vtc.node = sys.VMSToolStartNode;
-			vtc.infodir = sys.VMSToolInfoDirectory;
-			Assert.Equal(0, vtc.InitializeSystem());
-			Assert.Equal(0, vtc.Startup());
+			VMSToolTinyController vtc = EngineJobsTests.Controller(sys);
 			ColumnInfo sub = vtc.AnaDataColumns.First(ci => ci.Attr == "日付" && ci.Origin != "1");
 			Assert.Equal(0, vtc.LoadInputVDT("売上," + sub.ColName, ""));
 			Assert.True(File.Exists(Node(sys, "VMSSplit", "input-" + sub.ColFileName + ".vdt")));
