@@ -1,9 +1,10 @@
 #!/usr/bin/env bash
 # Builds everything (native stand-ins in stubs/ first, then All.sln) and runs every test project of All.sln
-# under Mono inside Xvfb, in one process; ends with "N passed, N failed" and a non-zero exit on any failure.
+# under Mono inside Xvfb, in one process, in the Japanese culture with the Windows UI fonts' stand-in stubs/fonts.conf;
+# ends with "N passed, N failed" and a non-zero exit on any failure.
 set -u
 cd "$(dirname "$0")"
-export MONO_IOMAP=all LANG=C.UTF-8
+export MONO_IOMAP=all LANG=ja_JP.UTF-8 FONTCONFIG_FILE="$PWD/stubs/fonts.conf"
 for mk in stubs/*/Makefile; do
 	[ -f "$mk" ] || continue
 	make -s -C "$(dirname "$mk")" || exit 1

@@ -247,7 +247,7 @@ namespace VMSToolLib.Tests
 			VMSToolTinyController vtc = Controller(sys);
 			Assert.Equal(0, vtc.LoadInput("店舗", "顧客 区分"));
 			Hashtable r = Make(vtc, "店舗", "", "すべて");
-			Assert.Equal(new[] { "店舗,件数", "新宿,6", "池袋,3", "渋谷,3" }, TestDir.Read((string)r["OutputCSVFile"]));
+			Assert.Equal(new[] { "店舗,件数", "渋谷,3", "新宿,6", "池袋,3" }, TestDir.Read((string)r["OutputCSVFile"]));
 			Assert.Equal(new[] { "Title,TypeName", "店舗,str", "件数,int" }, TestDir.Read((string)r["OutputCSVTypeFile"]));
 			Assert.Equal(new[] { "X,Y", "店舗,件数" }, TestDir.Read((string)r["OutputCSVLabelFile"]));
 			Assert.Equal(new[] { "Row,Column", "3,2" }, TestDir.Read((string)r["OutputCSVRowColumnFile"]));
@@ -259,7 +259,7 @@ namespace VMSToolLib.Tests
 			Assert.Equal("新宿,6", top[1]);
 			Assert.EndsWith(",6", top[2]);
 			r = Make(vtc, "店舗", "顧客 区分", "すべて");
-			Assert.Equal(new[] { "店舗.Key,顧客 区分.一般,顧客 区分.会員", "新宿,6,0", "池袋,0,3", "渋谷,0,3" }, TestDir.Read((string)r["OutputCSVFile"]));
+			Assert.Equal(new[] { "店舗.Key,顧客 区分.一般,顧客 区分.会員", "渋谷,0,3", "新宿,6,0", "池袋,0,3" }, TestDir.Read((string)r["OutputCSVFile"]));
 			Assert.True(vtc.MakeOutColInfo("input", "graph"));
 			string[] list = TestDir.Read(Path.Combine(vtc.outinfodir, "input", "list.txt"));
 			Assert.Equal(vtc.AnaDataColumns.Length.ToString(), list[0]);
