@@ -1,9 +1,8 @@
-// Stand-in for the Infragistics tab control: a strip of tab buttons over the selected tab's page, on System.Windows.Forms.
+// Stand-in for the Infragistics tab control: the selected tab's page over the control's whole area, on System.Windows.Forms.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
-using System.Drawing;
 using System.Windows.Forms;
 
 namespace Infragistics.Win.UltraWinTabControl
@@ -21,19 +20,13 @@ namespace Infragistics.Win.UltraWinTabControl
 	public delegate void SelectedTabChangedEventHandler(object sender, SelectedTabChangedEventArgs e);
 
 	/// <summary>
-	/// One tab: its key, its caption (on its button in the strip) and its page.
+	/// One tab: its key, its caption and its page.
 	/// </summary>
 	public class UltraTab
 	{
-		internal readonly Button m_button = new Button();
-
 		public string Key { get; set; }
 		public UltraTabPageControl TabPage { get; set; }
-		public string Text
-		{
-			get { return m_button.Text; }
-			set { m_button.Text = value; }
-		}
+		public string Text { get; set; }
 	}
 
 	public class UltraTabPageControl : Panel
@@ -46,13 +39,6 @@ namespace Infragistics.Win.UltraWinTabControl
 
 	public class UltraTabsCollection : Collection<UltraTab>
 	{
-		private readonly UltraTabControl m_owner;
-
-		internal UltraTabsCollection(UltraTabControl owner)
-		{
-			m_owner = owner;
-		}
-
 		public UltraTab this[string key]
 		{
 			get
@@ -75,29 +61,20 @@ namespace Infragistics.Win.UltraWinTabControl
 				Add(tab);
 			}
 		}
-
-		protected override void InsertItem(int index, UltraTab tab)
-		{
-			base.InsertItem(index, tab);
-			m_owner.AddTabButton(tab);
-		}
 	}
 
 	/// <summary>
-	/// Shows the selected tab's page below the tab strip, with the shared controls moved onto it.
+	/// Shows the selected tab's page over the whole control, as the designer sizes the pages, with the shared
+	/// controls moved onto it.
 	/// </summary>
 	public class UltraTabControl : Control, ISupportInitialize
 	{
-		private readonly FlowLayoutPanel m_strip = new FlowLayoutPanel();
 		private UltraTab m_selected;
 
 		public UltraTabControl()
 		{
-			Tabs = new UltraTabsCollection(this);
+			Tabs = new UltraTabsCollection();
 			SharedControls = new List<Control>();
-			m_strip.Dock = DockStyle.Top;
-			m_strip.Height = 24;
-			Controls.Add(m_strip);
 		}
 
 		public event SelectedTabChangedEventHandler SelectedTabChanged;
@@ -147,18 +124,10 @@ namespace Infragistics.Win.UltraWinTabControl
 			PerformLayout();
 		}
 
-		internal void AddTabButton(UltraTab tab)
-		{
-			tab.m_button.AutoSize = true;
-			tab.m_button.Click += delegate { SelectedTab = tab; };
-			m_strip.Controls.Add(tab.m_button);
-		}
-
 		private void ShowSelected()
 		{
 			foreach(UltraTab tab in Tabs)
 			{
-				tab.m_button.BackColor = tab == m_selected ? SystemColors.Window : SystemColors.Control;
 				if(tab.TabPage != null)
 				{
 					tab.TabPage.Visible = tab == m_selected;
@@ -178,8 +147,6 @@ namespace Infragistics.Win.UltraWinTabControl
 				page.Controls.Add(c);
 			}
 			page.Dock = DockStyle.Fill;
-			// Fill is laid out after the strip only when the page is first in the z-order.
-			page.BringToFront();
 		}
 	}
 }

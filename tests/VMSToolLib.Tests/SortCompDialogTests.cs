@@ -110,16 +110,16 @@ namespace VMSToolLib.Tests
 				text = c.AttrTextBox1.Text;
 				Click(c.StringSortToolBar, 3);
 				reversed = c.AttrTextBox1.Text;
-				// Select b新宿, press on it and drop it on the text box.
+				// Select a渋谷, press on it and drop it on the comma between c池袋 and b新宿.
 				TextBox tb = c.AttrTextBox1;
-				int start = tb.Text.IndexOf("b新宿");
+				int start = tb.Text.IndexOf("a渋谷");
 				tb.Select(start, 3);
 				Point end = tb.GetPositionFromCharIndex(start + 2);
 				Raise(tb, typeof(Control), "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, end.X + 2, end.Y + 2, 0));
 				Point p = tb.GetPositionFromCharIndex(start + 1);
 				Raise(tb, typeof(Control), "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, p.X + 2, p.Y + 2, 0));
-				Cursor.Position = tb.PointToScreen(new Point(tb.Width / 2, 5));
-				Raise(tb, typeof(Control), "OnDragDrop", new DragEventArgs(new DataObject("b新宿"), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy, DragDropEffects.Copy));
+				Cursor.Position = tb.PointToScreen(tb.GetPositionFromCharIndex(tb.Text.IndexOf(',')) + new Size(2, 5));
+				Raise(tb, typeof(Control), "OnDragDrop", new DragEventArgs(new DataObject("a渋谷"), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy, DragDropEffects.Copy));
 				dropped = tb.Text;
 			});
 			Assert.Equal("StringTab", tab);
@@ -127,8 +127,7 @@ namespace VMSToolLib.Tests
 			Assert.Equal("店舗", name);
 			Assert.Equal("a渋谷,b新宿,c池袋", text);
 			Assert.Equal("c池袋,b新宿,a渋谷", reversed);
-			// EM_CHARFROMPOS answers -1 here, so the drop puts the value first.
-			Assert.Equal("b新宿,c池袋,a渋谷", dropped);
+			Assert.Equal("c池袋,a渋谷,b新宿", dropped);
 			Assert.Equal("0", r["MakeGraph"]);
 		}
 
@@ -170,14 +169,16 @@ namespace VMSToolLib.Tests
 		public void NumberInTextColumnShowsItsRangeAndSavesAnIntegerRule()
 		{
 			VMSToolTinyController vtc = Controller();
-			string tab = null, range = null;
+			string tab = null, range = null, rule0 = null;
 			Open(vtc, "回", c => {
 				tab = c.SortTabControl.SelectedTab.Key;
+				rule0 = c.AutoSortValueLabel.Text;
 				range = string.Join("|", c.PrefixTextBox.Text, c.SuffixTextBox.Text, c.SortMinTextBox.Text, c.SortMaxTextBox.Text, c.SortStepTextBox.Text);
 				c.SortMaxTextBox.Text = "20";
 				Update(c);
 			});
 			Assert.Equal("IntStringTab", tab);
+			Assert.Equal("システム標準 (回)", rule0);
 			Assert.Equal("第|回|1||1", range);
 			SortAttrIntInfo rule = Rules<SortAttrIntInfo>(Path.Combine(vtc.sys.VMSToolWorkDirectory, "UserSortAttrInt1.csv"))[0];
 			Assert.Equal(new[] { "ユーザー設定", "第", "回", "1", "20" }, new[] { rule.DefType, rule.SortPrefix, rule.SortSuffix, rule.SortMinValue, rule.SortMaxValue });

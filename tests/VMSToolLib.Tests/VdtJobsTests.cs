@@ -220,7 +220,9 @@ namespace VMSToolLib.Tests
 			Thread t = new Thread(server.Start);
 			t.IsBackground = true;
 			t.Start();
-			foreach (string msg in new[] { "解析が終了しました", "second" }) {
+			// The long message's double-byte characters straddle the 4096-byte reads.
+			string longmsg = "x" + string.Concat(Enumerable.Repeat("解析が終了しました", 334));
+			foreach (string msg in new[] { longmsg, "second" }) {
 				using (Socket so = new Socket(AddressFamily.Unix, SocketType.Stream, ProtocolType.Unspecified)) {
 					for (int i = 0; !File.Exists("/tmp/" + name + ".pipe") && i < 50; i++) Thread.Sleep(100);
 					so.Connect(new PipeEndPoint(name));
@@ -229,7 +231,7 @@ namespace VMSToolLib.Tests
 			}
 			for (int i = 0; got.Count < 2 && i < 50; i++) Thread.Sleep(100);
 			got.Sort();
-			Assert.Equal(new[] { "second", "解析が終了しました" }, got.ToArray());
+			Assert.Equal(new[] { "second", longmsg }, got.ToArray());
 			// Disconnecting the instance that waits for the next client ends Start through PipeError.
 			Thread.Sleep(200);
 			Win32API.DisconnectNamedPipe(server.m_w32pipe);

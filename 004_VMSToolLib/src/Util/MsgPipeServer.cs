@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Text;
 using System.Threading;
 
@@ -145,7 +146,7 @@ namespace VMSToolLib.Util
         /// </summary>
         public void Start()
         {
-            string msg = "";
+            MemoryStream msg = new MemoryStream();
             byte[] apipemessage = new byte[4096];
             MsgPipeEventArgs e = new MsgPipeEventArgs();
             uint result = 0;
@@ -171,9 +172,9 @@ namespace VMSToolLib.Util
                     break;
                 }
 
-                // Each read returns up to 4096 bytes, decoded with code page 932 and appended, so
-                // msg ends as the whole message.
-                msg += Encoding.GetEncoding(932).GetString(apipemessage, 0, (int)result);
+                // Each read returns up to 4096 bytes; msg collects them, and the whole message is decoded
+                // with code page 932 at the end, so a double-byte character split between two reads stays whole.
+                msg.Write(apipemessage, 0, (int)result);
             }
 
             // Flush and disconnect both need the open handle, so CloseHandle must stay last.
@@ -181,7 +182,7 @@ namespace VMSToolLib.Util
             Win32API.DisconnectNamedPipe(m_w32pipe);
             Win32API.CloseHandle(m_w32pipe);
 
-            e.Message = msg;
+            e.Message = Encoding.GetEncoding(932).GetString(msg.ToArray());
 
             this.OnPipeEvent(e);
         }
