@@ -229,7 +229,7 @@ Public Class frmDateProc
         Else
             m_vmsObj.writeInfoMsg("対象時刻.列指定", "")
             m_vmsObj.writeInfoMsg("対象時刻.列指定.形式", fmtStrA)
-            m_vmsObj.writeInfoMsg("対象時刻.時刻指定", DateTimePicker3.Text)
+            m_vmsObj.writeInfoMsg("対象時刻.時刻指定", DateTimePicker3.Value.ToString(DateTimePicker3.CustomFormat))
         End If
         If RadioButton3.Checked Then
             m_vmsObj.writeInfoMsg("期間計算.基準時刻.列指定", ComboBox1.Text)
@@ -239,7 +239,7 @@ Public Class frmDateProc
         Else
             m_vmsObj.writeInfoMsg("期間計算.基準時刻.列指定", "")
             m_vmsObj.writeInfoMsg("期間計算.列指定.形式", fmtStrB)
-            m_vmsObj.writeInfoMsg("期間計算.基準時刻.時刻指定", DateTimePicker2.Text)
+            m_vmsObj.writeInfoMsg("期間計算.基準時刻.時刻指定", DateTimePicker2.Value.ToString(DateTimePicker2.CustomFormat))
         End If
         If RadioButton5.Checked Then
             m_vmsObj.writeInfoMsg("オフセット日付.オフセット指定.列指定", ComboBox2.Text)
@@ -597,7 +597,7 @@ Public Class frmDateProc
             PrintLine(fFileNo, oneLine)
         Else
             '対象時刻時刻指定
-            oneLine = "frmDate=""" & DateTimePicker3.Text & """;"
+            oneLine = "frmDate=""" & DateTimePicker3.Value.ToString(DateTimePicker3.CustomFormat) & """;"
             PrintLine(fFileNo, oneLine)
             ' A fixed time always uses "自動検出", whatever fmtStrA holds, because the picker text has
             ' its own fixed format.
@@ -648,7 +648,7 @@ Public Class frmDateProc
                 PrintLine(fFileNo, oneLine)
             Else
                 '基準時刻時刻指定
-                oneLine = "toDate=""" & DateTimePicker2.Text & """;"
+                oneLine = "toDate=""" & DateTimePicker2.Value.ToString(DateTimePicker2.CustomFormat) & """;"
                 PrintLine(fFileNo, oneLine)
                 oneLine = "toFormat=""自動検出"";"
                 PrintLine(fFileNo, oneLine)

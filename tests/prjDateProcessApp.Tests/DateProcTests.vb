@@ -153,17 +153,13 @@ Public Class DateProcTests
     End Sub
 
     <Fact>
-    Public Sub run_fixedTimeMode_writesTheTimes()
+    Public Sub run_fixedTimeMode_writesTheSavedTimes_andKeepsThem()
         Dim host As clsVmsObj = newHost("対象時刻.列指定=", "対象時刻.時刻指定=2010年03月31日　12:00:00",
                                         "期間計算.基準時刻.列指定=", "期間計算.基準時刻.時刻指定=2009年01月01日　00:00:00",
                                         "期間計算.基準時刻から=True", "オフセット日付.オフセット指定.列指定=",
                                         "オフセット日付.オフセット指定.オフセット=-2", "基本出力項目=年", "元データ出力=False")
-        Dim f As New frmDateProc()
-        f.loadObject(host)
-        ' Under Mono a DateTimePicker gives its Text only once its handle exists.
-        Dim h As IntPtr = ctl(Of DateTimePicker)(f, "DateTimePicker2").Handle
-        h = ctl(Of DateTimePicker)(f, "DateTimePicker3").Handle
-        Assert.True(f.run())
+        ' As the host runs a node without its dialog.
+        Assert.True(newNode(host).run())
         Assert.Equal(New String() {
             "frmDate=""2010年03月31日　12:00:00"";", "frmFormat=""自動検出"";", "baseItem={ ""年"" };",
             "baseAns=date_proc_info(frmDate,frmFormat,baseItem);",
@@ -172,7 +168,8 @@ Public Class DateProcTests
             "offsetNo=-2;", "offsetItem={ ""月数"" };",
             "offsetAns=date_proc_offset(frmDate,frmFormat,offsetNo,offsetItem);",
             "result=cbind(baseAns,periodAns,offsetAns);"}, File.ReadAllLines(host.scriptRun))
-        Assert.Contains("input=", infoFile(host))
+        Assert.Contains("対象時刻.時刻指定=2010年03月31日　12:00:00", infoFile(host))
+        Assert.Contains("期間計算.基準時刻.時刻指定=2009年01月01日　00:00:00", infoFile(host))
     End Sub
 
     ' A host whose script engine answers False or throws.
