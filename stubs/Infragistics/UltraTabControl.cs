@@ -9,7 +9,6 @@ namespace Infragistics.Win.UltraWinTabControl
 {
 	public enum UltraTabControlStyle
 	{
-		Default,
 		PropertyPage2003
 	}
 

@@ -3,14 +3,11 @@ namespace Infragistics.Win
 {
 	public enum DefaultableBoolean
 	{
-		Default,
-		True,
 		False
 	}
 
 	public enum UIElementButtonStyle
 	{
-		Default,
 		Button
 	}
 }

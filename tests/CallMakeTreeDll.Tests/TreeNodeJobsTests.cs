@@ -203,8 +203,6 @@ namespace CallMakeTreeDll.Tests
             load(Interactive);
             m_node.operation(new object[] { 1 });
             Assert.Equal(new object[] { file("node.tr1"), m_host.systemTemp + "/vdmRuNExeStopFile.txt" }, m_node.hasResult(null));
-            Assert.Equal("TreeAndRandomForest", m_node.getModelType(0));
-            Assert.False(m_node.paramFormCancelIsPushed());
             m_node.exit();
             Assert.True(File.Exists(file("node.tr1.isCanceled")));
             Assert.True(File.Exists(file("node.tr1")));

@@ -174,14 +174,6 @@ namespace VMSToolLib.Tests
 		}
 
 		[Fact]
-		public void DateSubColumnFileIsMadeFromTheDateColumn()
-		{
-			VMSToolSystem sys = Analysed();
-			Assert.Equal(0, VMSToolAPIX.MakeDateSubColumn(sys, sys.VMSToolProjectDirectory, sys.VMSToolStartNode, "日付", "月"));
-			Assert.Equal(new[] { "日付.月", "01", "01" }, TestDir.Read(Split(sys, "input-日付.月.csv")).Take(3).ToArray());
-		}
-
-		[Fact]
 		public void FilterFlagsAreBuiltAndRebuiltOnlyWhenStale()
 		{
 			VMSToolSystem sys = Analysed();

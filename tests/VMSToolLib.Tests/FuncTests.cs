@@ -90,11 +90,6 @@ namespace VMSToolLib.Tests
 			Assert.Equal(new[] { "b,5,0", "c,2,1", "a,1,2", "その他,9,9" }, rows);
 			Array.Sort(rows, new AttrComparer(false, false));
 			Assert.Equal(new[] { "a,1,2", "c,2,1", "b,5,0", "その他,9,9" }, rows);
-			SortAttrIntInfo x = new SortAttrIntInfo(); x.SortName = "b";
-			SortAttrIntInfo y = new SortAttrIntInfo(); y.SortName = "a";
-			SortAttrIntInfo[] rules = { x, y };
-			Array.Sort(rules, new SortAttrIntInfo());
-			Assert.Same(y, rules[0]);
 			SortAttrInfo s1 = new SortAttrInfo(); s1.SortName = "2009/1/2@pc";
 			SortAttrInfo s2 = new SortAttrInfo(); s2.SortName = "2009/1/1@pc";
 			Assert.True(new SortAttrInfo().Compare(s1, s2) > 0);

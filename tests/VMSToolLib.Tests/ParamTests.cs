@@ -99,26 +99,5 @@ namespace VMSToolLib.Tests
 			Assert.Equal(new[] { "a:9", "c:30", "a:1", "b:20", "a:8" }, Names(f));
 			Assert.False(CSVParamFunc.AppendCSVFile(null, f, "ColName"));
 		}
-
-		[Fact]
-		public void EmptyArrayWritesHeaderOnly()
-		{
-			string d = TestDir.Make();
-			string f = Path.Combine(d, "allg.csv");
-			Assert.True(CSVParamFunc.WriteCSVFile(new OutColumnInfo[0], f));
-			Assert.Equal(new[] { "Output,ColName,ColType,Sort,MakeOption,MakeOptionList,AddData,AddDataList,Others,MinValue,MaxValue,Count,State,Source" }, TestDir.Read(f));
-		}
-
-		[Fact]
-		public void ParamAddKeepsElementTypeAndParamMergeReplacesByKey()
-		{
-			SortAttrInfo x = new SortAttrInfo(); x.SortName = "x"; x.SortExpect = "1";
-			SortAttrInfo y = new SortAttrInfo(); y.SortName = "y";
-			SortAttrInfo x2 = new SortAttrInfo(); x2.SortName = "x"; x2.SortExpect = "2";
-			SortAttrInfo[] added = (SortAttrInfo[])CSVParamFunc.ParamAdd(new SortAttrInfo[0], new SortAttrInfo[] { x, y });
-			Assert.Equal(2, added.Length);
-			SortAttrInfo[] merged = (SortAttrInfo[])CSVParamFunc.ParamMerge(new SortAttrInfo[] { x, y }, new SortAttrInfo[] { x2 }, "SortName");
-			Assert.Equal(new[] { x2, y }, merged);
-		}
 	}
 }

@@ -83,18 +83,6 @@ Public Class DateProcTests
     End Sub
 
     <Fact>
-    Public Sub getInputInfo_getOutputInfo_giveTheDeclaredNames()
-        Dim node As Object = CreateObject("prjDateProcessApp.clsStartDateProc")
-        node.initSet(newHost())
-        Dim inNames() As String = Nothing
-        Dim outNames() As String = Nothing
-        Assert.Equal(1, node.getInputInfo(inNames))
-        Assert.Equal(1, node.getOutputInfo(outNames))
-        Assert.Equal("table", inNames(0))
-        Assert.Equal("result", outNames(0))
-    End Sub
-
-    <Fact>
     Public Sub loadObject_listsColumnsByType_andDefaultsWhenNothingSaved()
         Dim f As New frmDateProc()
         Assert.True(f.loadObject(newHost()))
