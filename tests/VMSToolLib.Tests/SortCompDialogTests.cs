@@ -68,6 +68,13 @@ namespace VMSToolLib.Tests
 			Raise(tb, typeof(ToolBar), "OnButtonClick", new ToolBarButtonClickEventArgs(tb.Buttons[button]));
 		}
 
+		// Drops the item with the cursor at the text box's point p.
+		static void Drop(TextBox tb, string item, Point p)
+		{
+			Cursor.Position = tb.PointToScreen(p);
+			Raise(tb, typeof(Control), "OnDragDrop", new DragEventArgs(new DataObject(item), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy, DragDropEffects.Copy));
+		}
+
 		// Presses Update and answers its question with OK.
 		static void Update(SortCompControl1 c)
 		{
@@ -101,7 +108,7 @@ namespace VMSToolLib.Tests
 		public void DialogOpensOnTheColumnAndItsButtonsReorderTheValues()
 		{
 			VMSToolTinyController vtc = Controller();
-			string tab = null, name = null, text = null, reversed = null, dropped = null;
+			string tab = null, name = null, text = null, reversed = null, dropped = null, droppedLast = null;
 			bool shown = false;
 			Hashtable r = Open(vtc, "店舗", c => {
 				tab = c.SortTabControl.SelectedTab.Key;
@@ -118,9 +125,13 @@ namespace VMSToolLib.Tests
 				Raise(tb, typeof(Control), "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, end.X + 2, end.Y + 2, 0));
 				Point p = tb.GetPositionFromCharIndex(start + 1);
 				Raise(tb, typeof(Control), "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, p.X + 2, p.Y + 2, 0));
-				Cursor.Position = tb.PointToScreen(tb.GetPositionFromCharIndex(tb.Text.IndexOf(',')) + new Size(2, 5));
-				Raise(tb, typeof(Control), "OnDragDrop", new DragEventArgs(new DataObject("a渋谷"), 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy, DragDropEffects.Copy));
+				Drop(tb, "a渋谷", tb.GetPositionFromCharIndex(tb.Text.IndexOf(',')) + new Size(2, 5));
 				dropped = tb.Text;
+				// Then c池袋 (first) dropped on the right part of the last value b新宿, over its last character.
+				tb.Select(0, 3);
+				Raise(tb, typeof(Control), "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0));
+				Drop(tb, "c池袋", tb.GetPositionFromCharIndex(tb.Text.Length - 1) + new Size(2, 5));
+				droppedLast = tb.Text;
 			});
 			Assert.Equal("StringTab", tab);
 			Assert.True(shown);
@@ -128,6 +139,7 @@ namespace VMSToolLib.Tests
 			Assert.Equal("a渋谷,b新宿,c池袋", text);
 			Assert.Equal("c池袋,b新宿,a渋谷", reversed);
 			Assert.Equal("c池袋,a渋谷,b新宿", dropped);
+			Assert.Equal("a渋谷,b新宿,c池袋", droppedLast);
 			Assert.Equal("0", r["MakeGraph"]);
 		}
 

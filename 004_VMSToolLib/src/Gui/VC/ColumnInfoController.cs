@@ -552,6 +552,8 @@ namespace VMSToolLib.Gui.VC
 			}
 			if(0 < nextap && nextap < text.Length)
 				return new int[]{nextap - 1, 1, wi};
+			if(text.Length <= nextap)
+				return new int[]{ text.Length, 0, len };
 			return new int[3];
 		}
 		public int GetCharIndexFromPosition(TextBox tb, Point point)
