@@ -114,9 +114,10 @@ namespace VAP.Bext.JsonRPC
                 string json_out = Newtonsoft.Json.JsonConvert.SerializeObject(showRequest, Newtonsoft.Json.Formatting.None);
                 if (m_websocket.Handshaked)
                 {
+                    // The event exists before Send, so a reply that ends in Terminate finds it to set.
+                    ManualResetEventSlim mres = MRES = new ManualResetEventSlim(false);
                     m_websocket.Send(json_out);
-                    MRES = new ManualResetEventSlim(false);
-                    MRES.Wait();
+                    mres.Wait();
                     MRES = null;
                 }
                 else

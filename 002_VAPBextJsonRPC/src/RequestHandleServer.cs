@@ -66,9 +66,9 @@ namespace VAP.Bext.JsonRPC
                     server = null;
                     throw new ApplicationException("fail to appServer.Start()");
                 }
+                //サーバのイベントハンドラを登録
+                server.SessionClosed += new SessionHandler<WebSocketSession, CloseReason>(socketServer_SessionClosed);
             }
-            //サーバのイベントハンドラを登録
-            server.SessionClosed += new SessionHandler<WebSocketSession, CloseReason>(socketServer_SessionClosed);
             
             if (server.State != ServerState.Running)
             {

@@ -101,9 +101,10 @@ namespace VAP.Bext.JsonRPC
                     }
                     file.Delete();
                     file.Refresh();
-                    while (file.Exists)
+                    for (int wait = 0; file.Exists; wait++)
                     {
-                        // 0.1s待つ
+                        // 0.1s待つ(10秒で諦める)
+                        if (wait == 100) { throw new System.IO.IOException("削除できません: " + delFileFullPathName); }
                         System.Threading.Thread.Sleep(100);
                         file.Refresh();
                     }
