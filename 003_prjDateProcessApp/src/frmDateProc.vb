@@ -55,6 +55,12 @@ Public Class frmDateProc
         CheckedListBox1.ClearSelected()
         CheckedListBox2.ClearSelected()
         CheckedListBox3.ClearSelected()
+        ' A failed loadInfo may have checked saved items already, so the defaults uncheck them all.
+        For Each clb As CheckedListBox In New CheckedListBox() {CheckedListBox1, CheckedListBox2, CheckedListBox3}
+            For n = 0 To clb.Items.Count - 1
+                clb.SetItemChecked(n, False)
+            Next
+        Next
         Label2.Text = "（日付形式＝自動検出）"
         Label3.Text = "（日付形式＝自動検出）"
         TabControl1.TabIndex = 1
@@ -437,7 +443,7 @@ Public Class frmDateProc
         ComboBox3.Text = ss
         ' Index 12 is the "曜日" entry in CheckedListBox1's item list. Reordering that list changes
         ' which item enables the weekday-name box here, in makeScriptFile and in the
-        ' SelectedIndexChanged handler.
+        ' SelectedIndexChanged and ItemCheck handlers.
         If CheckedListBox1.GetItemChecked(12) Then
             ComboBox3.Enabled = True
         Else
@@ -893,6 +899,14 @@ Public Class frmDateProc
         Else
             ComboBox3.Enabled = False
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Checking item 12 while it is already selected (the space key) changes no selection, so the
+    ''' same rule also follows the check itself; GetItemChecked still holds the old state here.
+    ''' </summary>
+    Private Sub CheckedListBox1_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles CheckedListBox1.ItemCheck
+        If e.Index = 12 Then ComboBox3.Enabled = (e.NewValue = CheckState.Checked)
     End Sub
 
 End Class

@@ -198,8 +198,9 @@ Public Class DateProcTests
         If invalid = "noItem" Then
             items.SetItemChecked(0, False)
         ElseIf invalid = "weekNames" Then
+            ' checked while already selected, as the space key does: no selection change
+            items.SelectedIndex = 12
             items.SetItemChecked(12, True)
-            ctl(Of ComboBox)(f, "ComboBox3").Enabled = True
             ctl(Of ComboBox)(f, "ComboBox3").Text = "月,火,水"
         Else
             ctl(Of RadioButton)(f, "RadioButton6").Checked = True
