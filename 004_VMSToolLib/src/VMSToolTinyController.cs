@@ -1588,7 +1588,7 @@ namespace VMSToolLib
                 bool flag9 = true;
                 if ((gi != 4) && (gi != 5))
                 {
-                    this.ReadCSV(outputXCSVFile, crosstype, vMSCommandName, flag6, resulth, ga, paramht, info, sumNames, outSumNames, crossNames, outCrossNames, ga.dsuffix, ga.otherx, ga.othery);
+                    flag9 = this.ReadCSV(outputXCSVFile, crosstype, vMSCommandName, flag6, resulth, ga, paramht, info, sumNames, outSumNames, crossNames, outCrossNames, ga.dsuffix, ga.otherx, ga.othery);
                 }
                 else if (gi == 4)
                 {
@@ -1606,7 +1606,7 @@ namespace VMSToolLib
                     {
                         str25 = info2.ColName;
                     }
-                    this.ReloadCSV2(inputVDTFile, file, "", "D", ch.ToString(), str24, str25, resulth, ga.dsuffix);
+                    flag9 = this.ReloadCSV2(inputVDTFile, file, "", "D", ch.ToString(), str24, str25, resulth, ga.dsuffix);
                 }
                 else if (gi == 5)
                 {
@@ -1618,7 +1618,7 @@ namespace VMSToolLib
                     {
                         ch = 'S';
                     }
-                    this.ReloadCSV2(file, inputVDTFile, "", "D", ch.ToString(), "Index", str24, resulth, ga.dsuffix);
+                    flag9 = this.ReloadCSV2(file, inputVDTFile, "", "D", ch.ToString(), "Index", str24, resulth, ga.dsuffix);
                 }
                 else
                 {
@@ -1642,6 +1642,8 @@ namespace VMSToolLib
                 else
                 {
                     this.statcheck.SendStatus("グラフ用データ作成に失敗しました。");
+                    resulth["ErrorMessage"] = "グラフ用データ作成に失敗しました。";
+                    resulth["Return"] = "17";
                 }
                 this.SetToolBarButtonBoolProp("GoptToolBar", "[3]", "Enabled", gi == 0, false);
                 if (gi == 0)
@@ -2420,9 +2422,9 @@ namespace VMSToolLib
             list2.Insert(0, num3.ToString());
             fileName = "list.txt";
             file = Path.Combine(path, fileName);
-            flag2 = Func.Line2File((string[])list.ToArray(typeof(string)), file);
+            flag2 &= Func.Line2File((string[])list.ToArray(typeof(string)), file);
             file = Path.Combine(str2, fileName);
-            flag2 = Func.Line2File((string[])list2.ToArray(typeof(string)), file);
+            flag2 &= Func.Line2File((string[])list2.ToArray(typeof(string)), file);
             fileName = "alli.csv";
             file = Path.Combine(path, fileName);
             CSVParamFunc.WriteCSVFile((OutColumnInfo[])list3.ToArray(typeof(OutColumnInfo)), file);
@@ -2640,7 +2642,7 @@ namespace VMSToolLib
                     {
                         src = VCUtil.MergeRecommends(src, sa, sortindex == 4);
                     }
-                    else
+                    else if (sa != null)
                     {
                         src = string.Join(",", sa);
                     }
@@ -3228,10 +3230,10 @@ namespace VMSToolLib
         /// Derives the column type codes from the tally CSV (matrix and cross flags), then runs the
         /// full ReloadCSV with default labels.
         /// </summary>
-        public void ReadCSV(string csvfullpath, string rtype, string cmd, bool blabel, Hashtable resulth, GraphArgs ga, Hashtable paramht, ColumnInfo sumupci, string[] sumnames, string[] outsumnames, string[] crossnames, string[] outcrossnames, string dsuffix, bool otherx, bool othery)
+        public bool ReadCSV(string csvfullpath, string rtype, string cmd, bool blabel, Hashtable resulth, GraphArgs ga, Hashtable paramht, ColumnInfo sumupci, string[] sumnames, string[] outsumnames, string[] crossnames, string[] outcrossnames, string dsuffix, bool otherx, bool othery)
         {
             string attrs = Func.MakeTMSSumupAttribute(csvfullpath, rtype == "マトリックス", cmd == "Cross1");
-            this.ReloadCSV(csvfullpath, null, attrs, null, null, rtype, cmd, blabel, resulth, ga, paramht, sumupci, sumnames, outsumnames, crossnames, outcrossnames, dsuffix, otherx, othery);
+            return this.ReloadCSV(csvfullpath, null, attrs, null, null, rtype, cmd, blabel, resulth, ga, paramht, sumupci, sumnames, outsumnames, crossnames, outcrossnames, dsuffix, otherx, othery);
         }
 
         private void InitializeSortCompControl(SortCompDlg dlg, SortCompControl1 scc1, SortCompController2 scc, VMSToolTinyController vtc)
@@ -3266,6 +3268,7 @@ namespace VMSToolLib
             }
             catch (Exception)
             {
+                flag = false;
             }
             finally
             {
@@ -3361,6 +3364,7 @@ namespace VMSToolLib
                     if (info.Origin != "1")
                     {
                         flag = false;
+                        num7 = 0;
                         str5 = info.Attr;
                         str2 = "input-" + Func.FStrEncode(str5) + ".csv";
                         str10 = Path.Combine(outFieldDir, str2);
@@ -3523,6 +3527,7 @@ namespace VMSToolLib
                     if (info.Origin != "1")
                     {
                         flag = false;
+                        num7 = 0;
                         str5 = info.Attr;
                         str2 = "input-" + Func.FStrEncode(str5) + ".vdt";
                         str10 = Path.Combine(outFieldDir, str2);

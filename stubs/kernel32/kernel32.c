@@ -8,7 +8,7 @@
 #include <sys/stat.h>
 #include <sys/un.h>
 
-#define ERROR_HANDLE_EOF 38
+#define ERROR_BROKEN_PIPE 109
 
 static __thread unsigned int last_error;
 
@@ -91,13 +91,13 @@ int ConnectNamedPipe(long pipe, void *overlapped)
 	return 1;
 }
 
-/* fails with ERROR_HANDLE_EOF once the client has closed its end */
+/* fails with ERROR_BROKEN_PIPE once the client has closed its end, as a Windows pipe does */
 int ReadFile(long file, void *buffer, unsigned int toRead, unsigned int *read_bytes, void *overlapped)
 {
 	ssize_t n = read(file, buffer, toRead);
 	*read_bytes = n > 0 ? (unsigned int)n : 0;
 	if (n < 0) return fail();
-	if (n == 0) { last_error = ERROR_HANDLE_EOF; return 0; }
+	if (n == 0) { last_error = ERROR_BROKEN_PIPE; return 0; }
 	return 1;
 }
 

@@ -42,7 +42,7 @@ namespace VMSToolLib.Tests
 			Assert.Equal("2009", cd.calcBasicInfoBusinessYear(mar));
 			Assert.Equal("1", cd.calcBasicInfoQuarter(new DateTime(2010, 4, 1)));
 			Assert.Equal("2009/02/28", cd.calcBasicInfoEndOfMonth(new DateTime(2009, 2, 3), "yyyy/MM/dd"));
-			Assert.Equal("2009/03/01", cd.calcBasicInfoStartOfMonth(new DateTime(2009, 2, 3), "yyyy/MM/dd"));
+			Assert.Equal("2009/02/01", cd.calcBasicInfoStartOfMonth(new DateTime(2009, 2, 3), "yyyy/MM/dd"));
 			cd.DoubleStartDate = new DateTime(2009, 1, 1);
 			Assert.Equal(1.5, cd.calcBasicInfoDouble0(new DateTime(2009, 1, 2, 12, 0, 0)));
 		}

@@ -85,6 +85,15 @@ namespace VMSToolLib.Tests
 		}
 
 		[Fact]
+		public void ARowShortOfTheHeaderHasItsMissingCellsEmpty()
+		{
+			string d = TestDir.Make();
+			string outcsv = Path.Combine(d, "input1.csv");
+			Assert.NotNull(new CSVColumnJudge().MakeCSVInfo(TestDir.Write(d, "in.csv", "a,b,c", "1,x,y", "2"), 0, -1, outcsv, "", "", false));
+			Assert.Equal(new[] { "a,b,c", "1,x,y", "2,空欄,空欄" }, TestDir.Read(outcsv));
+		}
+
+		[Fact]
 		public void AttributeFileDropsTwoLeadingColumnsAndTextNameAndRenamesIndex()
 		{
 			string d = TestDir.Make();

@@ -177,6 +177,9 @@ namespace VMSToolLib.Tests
 			Assert.Equal(new[] { 1, 2, 2, 1 }, len);
 			Assert.Equal(StrPat.StrNA, pat[1]);
 			Assert.Null(m0p);
+			// Repeated numbers of one length, as the CSV path judges them.
+			File.WriteAllText(input, "VDTSTUB\n番号\n1\n101\n102\n101\n");
+			Assert.Equal("ID", cj.SetupVDT1(dir, input, old, out m0p, out pat, out len, out num).VMSUtilType);
 		}
 
 		// A client's end of a pipe of the kernel32 stand-in: the Unix socket /tmp/<name>.pipe.
@@ -232,6 +235,8 @@ namespace VMSToolLib.Tests
 			for (int i = 0; got.Count < 2 && i < 50; i++) Thread.Sleep(100);
 			got.Sort();
 			Assert.Equal(new[] { "second", longmsg }, got.ToArray());
+			// A client closing its end is the normal end of its message, no error.
+			Assert.Null(error);
 			// Disconnecting the instance that waits for the next client ends Start through PipeError.
 			Thread.Sleep(200);
 			Win32API.DisconnectNamedPipe(server.m_w32pipe);

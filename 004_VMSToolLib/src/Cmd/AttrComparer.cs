@@ -84,8 +84,8 @@ namespace VMSToolLib.Cmd
 				// 最後に持っていく
 				if( x0 == "その他" ) {
 					// With m_sonota set, a row labelled その他 always sorts after any other row,
-					// whatever the sort direction; two その他 rows return 1 both ways.
-					return 1;
+					// whatever the sort direction; two その他 rows are equal.
+					return ( y0 == "その他" ) ? 0 : 1;
 				}
 				if( y0 == "その他" ) {
 					return -1;

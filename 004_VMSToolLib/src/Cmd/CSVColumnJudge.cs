@@ -327,16 +327,17 @@ namespace VMSToolLib.Cmd
 					// Row numbers start at 1 for the first data line. The header is not counted.
 					lineCtr++;
 					aline=buff.Split(",".ToCharArray());
+					// A row short of the header's fields has its missing trailing cells empty.
+					if(aline.Length<tmpaline.Length)
+						Array.Resize(ref aline, tmpaline.Length);
 					tmpComp= ModifyLine(lineno,lineCtr,aline,startrm,endrmn);
 					
-					// Every data row must yield at least cols fields after trimming. A shorter row
-					// throws and the whole call returns null.
 					for(ctr=0;ctr<cols;ctr++)
 					{
 						if (ctr>=cols) break;
 						// Empty cells become "空欄" both for type judging and in the written CSV.
 						// The original empty value is not kept.
-						if(tmpComp[ctr]=="")
+						if(tmpComp[ctr]==""||tmpComp[ctr]==null)
 							tmpComp[ctr]="空欄";
 						judges[ctr].Put(tmpComp[ctr]);
 					}

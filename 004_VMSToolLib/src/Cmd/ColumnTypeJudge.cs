@@ -1201,8 +1201,9 @@ namespace VMSToolLib.Cmd
             bool all1 = false;
             // Every row has its own value only when the distinct count equals the row count.
             if(datac == dataline){ all1 = true; }
+            // All distinct values have one length (all1l), as Judge() finds from its length table.
             bool all1l = false;
-            if(datac == 1){ all1l = true; }
+            if(datac > 0 && Array.TrueForAll(ibuf, l => l == ibuf[0])){ all1l = true; }
             CharType ct  = new CharType(); ct.InitCharType();
             CharType sumct = new CharType(); sumct.InitCharType();
             StringType st = new StringType(); st.InitStringType();

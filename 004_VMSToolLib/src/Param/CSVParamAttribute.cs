@@ -100,6 +100,7 @@ namespace VMSToolLib.Param
             MaybeDbl = 0;
             IsLetter = 0;
             MaybeTime = 0;
+            IsIntLetter = 0;
             IntConti = 0;
             IntString = 0;
         }

@@ -189,6 +189,8 @@ namespace VMSToolLib.Sys
 					objLoad.LoadParam(oFile);
 					oFile.ShowDialog();
 				} catch(System.Exception) {
+				} finally {
+					if (oFile != null) oFile.Dispose();
 				}
 			}
 
@@ -382,6 +384,7 @@ namespace VMSToolLib.Sys
 
 			} catch(System.Exception) {
 			}
+			process.Close();
 
 			// A completion line seen on standard output forces 0 even when the exit code is
 			// non-zero, or when an exception follows reading it. Without that line the engine's
@@ -408,7 +411,7 @@ namespace VMSToolLib.Sys
 			string libname = "集計";
 			string ananame = "集計01.vms";
 			string workdir = Path.Combine(libdir, libname);
-			obj.Exec(libdir, libname, ananame, workdir, null, null);
+			obj.Exec(libdir, libname, ananame, workdir, null, null, null);
 
 			obj.RunCommand(@"c:\opt\Python25\python.exe", new string[] { @"vs2.py", @"C:\PROGRA~1\VENDOR~1\VISUAL~1\Users\user01\temp\vmstool1\vmstool\info\VMSToolInfo.txt", "nogui" },
 				null,

@@ -257,7 +257,7 @@ namespace VMSToolLib.Util
 		public string calcBasicInfoHolidayFlag(DateTime date)
 		{
 			//基本情報（休日平日のフラグ）
-			string fmt = date.ToString("yyyy/M/d");
+			string fmt = date.ToString("yyyy/M/d", System.Globalization.CultureInfo.InvariantCulture);
 			string hname = (string)m_holidayTable[fmt];//祝日の名称
 			// A date missing from the table falls back to the weekday rule, so an empty table
 			// gives only Saturday and Sunday as 休日.
@@ -296,7 +296,7 @@ namespace VMSToolLib.Util
 		{
 			int maxDay= DateTime.DaysInMonth(date.Year ,date.Month );
 			DateTime dat=new DateTime(date.Year,date.Month,maxDay);
-			dat=dat.AddDays(1.0);
+			dat=dat.AddDays(1.0-maxDay);
 			return dat.ToString(dateFormat);
 		}
 		public string calcBasicInfoCloseDay(DateTime date,int closeDay)

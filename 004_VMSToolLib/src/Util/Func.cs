@@ -173,7 +173,7 @@ namespace VMSToolLib.Util
 			StackFrame		sf;
 
 			// n counts frames the same way as the other overload: 1 is the direct caller.
-			if( st.FrameCount>n-1 ) {
+			if( st.FrameCount>n ) {
 				sf = st.GetFrame(n);
 				s = sf.GetMethod().Name;
 			}
@@ -2041,6 +2041,7 @@ namespace VMSToolLib.Util
 			bool			found=false;
 			char			onec = '0';
 			for( i=0; i<n; i++ ) {
+				if( sumnames[i].Length == 0 ) continue;
 				onec = sumnames[i][0];
 				if( Char.IsDigit( onec ) ) {
 					found = true;

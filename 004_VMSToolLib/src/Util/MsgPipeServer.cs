@@ -72,7 +72,8 @@ namespace VMSToolLib.Util
                     return;
                 }
 
-                if (!Win32API.ConnectNamedPipe(m_w32pipe, IntPtr.Zero))
+                // A client that connected before this call leaves ERROR_PIPE_CONNECTED (535): the pipe is connected.
+                if (!Win32API.ConnectNamedPipe(m_w32pipe, IntPtr.Zero) && Win32API.GetLastError() != 535)
                 {
                     e.Message = "err connect" + Win32API.GetLastError();
                     // The handle is closed before PipeError runs, so a throwing handler cannot
@@ -84,6 +85,7 @@ namespace VMSToolLib.Util
 
                 MsgPipe pipeInfo = new MsgPipe(m_w32pipe);
                 pipeInfo.PipeEvent += new MsgPipe.MsgPipeEventHandler(pipeInfo_PipeEvent);
+                pipeInfo.PipeError += new MsgPipe.MsgPipeEventHandler(pipeInfo_PipeError);
 
                 ThreadStart ts = new ThreadStart(pipeInfo.Start);
                 Thread myThread = new Thread(ts);
@@ -100,6 +102,14 @@ namespace VMSToolLib.Util
             {
                 PipeEvent(this, se);
             }
+        }
+
+        // 読み込みエラーを PipeError で渡す
+        private void pipeInfo_PipeError(object sender, MsgPipeEventArgs e)
+        {
+            MsgPipeServerEventArgs se = new MsgPipeServerEventArgs();
+            se.Message = e.Message;
+            this.OnPipeError(se);
         }
     }
 
@@ -140,8 +150,9 @@ namespace VMSToolLib.Util
         }
 
         /// <summary>
-        /// Runs on its own thread and reads until ReadFile fails. Error 38 ends the loop without
-        /// PipeError; any other error raises PipeError. PipeEvent is still raised afterwards with
+        /// Runs on its own thread and reads until ReadFile fails. Error 38 (end of file) or 109 (the
+        /// client closed its end, the normal end of a message) ends the loop without PipeError; any
+        /// other error raises PipeError. PipeEvent is still raised afterwards with
         /// whatever text was read.
         /// </summary>
         public void Start()
@@ -163,7 +174,7 @@ namespace VMSToolLib.Util
                 if (!ret)
                 {
                     uint eret = Win32API.GetLastError();
-                    if (eret == 38)
+                    if (eret == 38 || eret == 109)
                     {
                         break;
                     }

@@ -206,6 +206,8 @@ namespace VMSToolLib.Util
 			}
 			catch(Exception)
 			{
+				// A read that fails partway loads nothing, as the other failures do.
+				return null;
 			}
 			Type t = null;
 			Assembly asm = null;

@@ -172,6 +172,7 @@ namespace VMSToolLib.Util
 			System.Windows.Forms.MessageBox.Show(start.ToString());
 			Array.Sort(col1s);
 			System.Windows.Forms.MessageBox.Show(DateTime.Now.ToString());
+			System.IO.FileStream fs = null;
 			try
 			{
 
@@ -179,7 +180,7 @@ namespace VMSToolLib.Util
 			string path = @"K:\devuser\test\tmp\sample\bigs.vdt";
 			p1 = System.IO.Path.GetFullPath(@"..\..\..\testdata\vssample1.vdt");
 			string fpath = path;
-			System.IO.FileStream fs = new System.IO.FileStream(
+			fs = new System.IO.FileStream(
 				fpath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read);
 			byte[] b = new byte[8];
 			int colmax = 0;
@@ -258,7 +259,7 @@ namespace VMSToolLib.Util
 			}
 
 			// get 1 line
-			fs.Seek(jj*(rowmax-1), System.IO.SeekOrigin.Current);
+			fs.Seek((long)jj*(rowmax-1), System.IO.SeekOrigin.Current);
 			long currrows = 0;
 			int in1 = 0;
 			while (fs.Read(b1,0,1) != 0)
@@ -270,10 +271,13 @@ namespace VMSToolLib.Util
 					in1 = in1+1;
 				}
 			}
-			fs.Close();
 			}
 			catch(System.Exception )
 			{
+			}
+			finally
+			{
+				if (fs != null) fs.Close();
 			}
 			return true;
 		}

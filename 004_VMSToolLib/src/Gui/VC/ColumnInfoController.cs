@@ -257,10 +257,13 @@ namespace VMSToolLib.Gui.VC
 					SortCompControl.imageList1.ImageSize = new Size(w, h);
 					Bitmap obmp = new Bitmap(w, h);
 					Graphics gItem = System.Drawing.Graphics.FromImage(obmp);
+					SolidBrush brush = new SolidBrush(AttrTextBox1.ForeColor);
 					gItem.DrawString(itemText, 
 							AttrTextBox1.Font, 
-							new SolidBrush(AttrTextBox1.ForeColor), 
+							brush, 
 							0f, 0f);
+					brush.Dispose();
+					gItem.Dispose();
 
 					SortCompControl.imageList1.Images.Add(obmp);
 					// The drag image has to be ended after DoDragDrop returns, whatever the

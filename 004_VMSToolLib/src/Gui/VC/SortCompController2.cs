@@ -105,6 +105,7 @@ namespace VMSToolLib.Gui.VC
                     SortCompControl.SumupListBox.Font).Width;
                 max = Math.Max(max, w);
             }
+            g.Dispose();
             // The horizontal extent is set to the widest item's pixel width plus 1, so the longest
             // column name can be scrolled fully into view.
             SortCompControl.SumupListBox.HorizontalExtent = max + 1;
@@ -434,8 +435,9 @@ namespace VMSToolLib.Gui.VC
                         SortCompControl.SortTabControl.Tabs["StringTab"];
 
                     attrext = csi.Recommends;
-                    // When sort info exists, the fifth output string takes the place of the plain
-                    // recommendation as the attribute text shown to the user.
+                    // When sort info exists, the fourth output string (the rule's order followed by
+                    // the values it lacks) takes the place of the plain recommendation as the
+                    // attribute text shown to the user.
                     if (csi.Asr != null) { attrext = csi.Asr.Outs[3]; }
                     if (first)
                     {
