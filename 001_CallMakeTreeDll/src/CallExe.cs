@@ -62,7 +62,15 @@ namespace CallMakeTreeDll
                     }
                 }
             }
-            catch { }
+            catch
+            {
+                // A file that can't be removed would end the wait with an old result.
+                if (pd.isVisible)
+                {
+                    pd.Close();
+                }
+                return "実行できませんでした。ウィンドウを閉じて、再度実行してください。";
+            }
             finally
             {
                 if (writer != null)

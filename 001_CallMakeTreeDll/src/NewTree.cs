@@ -799,6 +799,7 @@ namespace CallMakeTreeDll
             if (!File.Exists(treeParam.ansFileName))
             {
                 errMsg = "全成長に失敗しました。";
+                Directory.SetCurrentDirectory(back);
                 return hstType;
             }
 
@@ -968,20 +969,20 @@ namespace CallMakeTreeDll
 
             // A stale answer file is cleared first, so any text read after the call comes from
             // this run.
-            if (File.Exists(treeParam.ansFileName+ "/.fSpliterAnswer"))
-                File.Delete(treeParam.ansFileName + "/.fSpliterAnswer");
+            if (File.Exists(treeParam.ansFileName+ ".fSpliterAnswer"))
+                File.Delete(treeParam.ansFileName + ".fSpliterAnswer");
 
             errMsg = callExe.startDllRuning(dllRunNode, ref dllResult, ref dllArgs);
 
-            if (File.Exists(treeParam.ansFileName + "/.fSpliterAnswer"))
+            if (File.Exists(treeParam.ansFileName + ".fSpliterAnswer"))
             {
-                using (StreamReader sr = new StreamReader(treeParam.ansFileName + "/.fSpliterAnswer", System.Text.Encoding.GetEncoding("shift-jis")))
+                using (StreamReader sr = new StreamReader(treeParam.ansFileName + ".fSpliterAnswer", System.Text.Encoding.GetEncoding("shift-jis")))
                 {
                     // Text the DLL wrote for the forced split replaces errMsg from the call.
                     errMsg = sr.ReadToEnd().TrimEnd();
                     sr.Close();
                 }
-                File.Delete(treeParam.ansFileName + "/.fSpliterAnswer");
+                File.Delete(treeParam.ansFileName + ".fSpliterAnswer");
             }
             if (dllRunNode == null)
             {
@@ -1100,10 +1101,12 @@ namespace CallMakeTreeDll
             dllArgs.lngArgs = new int[] { 0 };
             dllArgs.strArg1 = treeParam.tr1RefPath;
 
-            // This early return comes after the directory change, so the current directory is left
-            // at systemCmd.
+            // The early returns come after the directory change, so they change it back first.
             if (!File.Exists(treeParam.fileName))
+            {
+                Directory.SetCurrentDirectory(back);
                 return hstType;
+            }
             FileInfo tr = new FileInfo(treeParam.fileName);
 
             // An empty data sheet file together with an existing restart file is rejected.
@@ -1112,6 +1115,7 @@ namespace CallMakeTreeDll
                 if ( File.Exists(treeParam.tr1RefPath))
                 {
                     errMsg = "Restart File Error!";
+                    Directory.SetCurrentDirectory(back);
                     return hstType;
                 }
                 else
@@ -1473,9 +1477,8 @@ namespace CallMakeTreeDll
 
                     string str = sr.ReadLine();
                     str = sr.ReadLine();
-                    // If the file is missing or unreadable, the format stays as it was (null on
-                    // first load). If reading fails after line 2, the format is left without its
-                    // f/e suffix.
+                    // If the file is missing or a line is not a number, the digits and notation read
+                    // so far (3 and fixed by default) make the format in the catch below.
                     digit = int.Parse(str);
                     number_print_format = "%." + digit;
                     str = sr.ReadLine();
@@ -1489,6 +1492,7 @@ namespace CallMakeTreeDll
             }
             catch
             {
+                number_print_format = "%." + digit + (val == 0 ? "f" : "e");
             }
         }
 
