@@ -1,4 +1,4 @@
-' Does the host program's part for the date-processing node (003): loads it on a CSV table and calls it.
+' Does the host program's part for the date-processing node (prjDateProcessApp): loads it on a CSV table and calls it.
 Imports System.IO
 
 Module DateProcessHost

@@ -1,4 +1,4 @@
-// Stand-in for Excel's interop types (Microsoft.Office.Interop.Excel): only the names that 001 puts in signatures.
+// Stand-in for Excel's interop types (Microsoft.Office.Interop.Excel): only the names that CallMakeTreeDll puts in signatures.
 namespace Microsoft.Office.Interop.Excel
 {
 	public interface Application

@@ -1,4 +1,4 @@
-/* Stand-in for the comctl32.dll drag-image calls of part 004 (ImageList_BeginDrag, DragEnter, DragMove, DragLeave, EndDrag).
+/* Stand-in for the comctl32.dll drag-image calls of VMSToolLib (ImageList_BeginDrag, DragEnter, DragMove, DragLeave, EndDrag).
  * The drag image is drawing only, and Mono's image lists have no native handle: nothing is drawn, and each call succeeds. */
 int ImageList_BeginDrag(void *himlTrack, int iTrack, int dxHotspot, int dyHotspot)
 {

@@ -1,4 +1,4 @@
-/* Stand-in for the kernel32.dll calls of part 004: SetEnvironmentVariable, GetLastError and the named-pipe server calls.
+/* Stand-in for the kernel32.dll calls of VMSToolLib: SetEnvironmentVariable, GetLastError and the named-pipe server calls.
  * A pipe \\.\pipe\NAME is the Unix socket /tmp/NAME.pipe; a handle is a socket descriptor. */
 #include <stdlib.h>
 #include <string.h>

@@ -1,4 +1,4 @@
-// Stand-in for the host's script engine vmsScript.exe: runs the expanded templates of 004_VMSToolLib/lib.
+// Stand-in for the host's script engine vmsScript.exe: runs the expanded templates of VMSToolLib/lib.
 using System;
 using System.Collections.Generic;
 using System.IO;
