@@ -101,7 +101,7 @@ namespace VAP.Bext.JsonRPC
                     int[] colTypesTmp = new int[nColNums[i]];
                     for (int j = 0; j < nColNums[i]; j++)
                     {
-                        colTypesTmp[j] = (int)colTypes[j];
+                        colTypesTmp[j] = colTypes[j];
                     }
                     inputFiles[i] = new ShowRequestInputFileInfo(
                         inputFileNames[i], inputFileArgNames[i], nRowNums[i], nColNums[i], colNamesTmp, colTypesTmp);

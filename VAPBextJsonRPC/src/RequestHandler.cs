@@ -178,8 +178,8 @@ namespace VAP.Bext.JsonRPC
                 if (request.method_name == "Run")
                 {
                     // INPファイル出力
-                    var ifo_pathname = (string)request.ifo_filename;
-                    var ifo_text = (IList<string>)request.ifo_contents;
+                    var ifo_pathname = request.ifo_filename;
+                    var ifo_text = request.ifo_contents;
                     if (ifo_text != null && ifo_text.Count > 0)
                     {
                         var encoding = Encoding.GetEncoding(932);
