@@ -75,7 +75,6 @@ Public Class frmDateProc
         '-----------------------------------------------
         'データ元情報（データサイズ）取得
         m_vmsObj = vmsObj
-        Dim errMsg As String = ""
         Dim i As Integer
         Try
             i = 0
@@ -155,45 +154,45 @@ Public Class frmDateProc
 
         makeInfo()
 
-        Dim errMsg() As String
-        ReDim errMsg(1)
+        Dim infoMsg() As String
+        ReDim infoMsg(1)
 
-        Dim i As Integer = 1
-        errMsg(0) = ""
+        Dim nMsg As Integer = 1
+        infoMsg(0) = ""
         ' A column is listed only if its mode is column, its name is not blank and its output list
         ' has a check. Each entry is a name and a type code, e.g. "input=A,1,B,2". The same column
         ' chosen twice is listed twice.
         If Trim(ComboBox4.Text) <> "" And RadioButton7.Checked And checkedItemNum(CheckedListBox1) > 0 Then
             Dim index As Long = searchIndex(colName, ComboBox4.Text)
-            If errMsg(0) = "" Then
-                errMsg(0) = "input=" & colName(index) & "," & colType(index)
+            If infoMsg(0) = "" Then
+                infoMsg(0) = "input=" & colName(index) & "," & colType(index)
             Else
-                errMsg(0) = errMsg(0) & "," & colName(index) & "," & colType(index)
+                infoMsg(0) = infoMsg(0) & "," & colName(index) & "," & colType(index)
             End If
         End If
 
         If Trim(ComboBox1.Text) <> "" And RadioButton3.Checked And checkedItemNum(CheckedListBox2) > 0 Then
             Dim index As Long = searchIndex(colName, ComboBox1.Text)
-            If errMsg(0) = "" Then
-                errMsg(0) = "input=" & colName(index) & "," & colType(index)
+            If infoMsg(0) = "" Then
+                infoMsg(0) = "input=" & colName(index) & "," & colType(index)
             Else
-                errMsg(0) = errMsg(0) & "," & colName(index) & "," & colType(index)
+                infoMsg(0) = infoMsg(0) & "," & colName(index) & "," & colType(index)
             End If
         End If
         If Trim(ComboBox2.Text) <> "" And RadioButton5.Checked And checkedItemNum(CheckedListBox3) > 0 Then
             Dim index As Long = searchIndex(colName, ComboBox2.Text)
-            If errMsg(0) = "" Then
-                errMsg(0) = "input=" & colName(index) & "," & colType(index)
+            If infoMsg(0) = "" Then
+                infoMsg(0) = "input=" & colName(index) & "," & colType(index)
             Else
-                errMsg(0) = errMsg(0) & "," & colName(index) & "," & colType(index)
+                infoMsg(0) = infoMsg(0) & "," & colName(index) & "," & colType(index)
             End If
         End If
         ' With no column listed, the message still carries the bare "input=" prefix.
-        If errMsg(0) = "" Then
-            errMsg(0) = "input="
+        If infoMsg(0) = "" Then
+            infoMsg(0) = "input="
         End If
 
-        m_vmsObj.writeInfoMsgClose(i, errMsg)
+        m_vmsObj.writeInfoMsgClose(nMsg, infoMsg)
 
         'スクリプトファイル生成
         Dim scriptFile As String
