@@ -224,7 +224,6 @@ Public Class frmDateProc
     ''' </summary>
     Public Function makeInfo() As Boolean
         Dim i As Integer
-        Dim ans As Boolean
 
         Dim ss As String = ""
         If RadioButton7.Checked Then
@@ -307,8 +306,7 @@ Public Class frmDateProc
             m_vmsObj.writeInfoMsg("元データ出力", "False")
         End If
 
-        ans = True
-        makeInfo = ans
+        makeInfo = True
     End Function
 
     ''' <summary>
