@@ -549,13 +549,13 @@ Public Class frmDateProc
             Return False
         End If
         If (ComboBox3.Enabled) Then
-            Dim tmp() As String
-            tmp = Split(ComboBox3.Text, ",")
+            Dim weekNames() As String
+            weekNames = Split(ComboBox3.Text, ",")
             ' Weekday names need at least eight comma-separated entries (UBound 7 or more): seven
             ' days, then the value for an invalid date. For example "1,2,3,4,5,6,7,-1" passes, and
             ' "月,火,水" fails with UBound 2.
-            If (UBound(tmp) < 7) Then
-                MsgBox("曜日名指定は正しくありません" & UBound(tmp))
+            If (UBound(weekNames) < 7) Then
+                MsgBox("曜日名指定は正しくありません" & UBound(weekNames))
                 Return False
             End If
         End If
@@ -622,14 +622,14 @@ Public Class frmDateProc
             oneLine = "baseItem=" & ss
             PrintLine(fFileNo, oneLine)
             If (CheckedListBox1.GetItemChecked(12)) Then    ' 曜日指定有の場合
-                Dim tmp() As String
-                tmp = Split(ComboBox3.Text, ",")
-                oneLine = "weekName={ """ & tmp(0) & """"
-                ' This writes exactly tmp(0) to tmp(7), and any further entries are dropped. The
-                ' eight-entry minimum is enforced only while ComboBox3 is enabled, which follows
-                ' the check on item 12.
+                Dim weekNames() As String
+                weekNames = Split(ComboBox3.Text, ",")
+                oneLine = "weekName={ """ & weekNames(0) & """"
+                ' This writes exactly weekNames(0) to weekNames(7), and any further entries are
+                ' dropped. The eight-entry minimum is enforced only while ComboBox3 is enabled,
+                ' which follows the check on item 12.
                 For i = 1 To 7
-                    oneLine = oneLine & ",""" & tmp(i) & """"
+                    oneLine = oneLine & ",""" & weekNames(i) & """"
                 Next
                 oneLine = oneLine & " };"
                 PrintLine(fFileNo, oneLine)
