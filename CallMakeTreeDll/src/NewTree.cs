@@ -68,7 +68,7 @@ namespace CallMakeTreeDll
 
             parameter_list_set();
 
-            dllRunNode = (vmsNodeRun)((clsVmsObj)m_vmsObj).getDllRunNode();
+            dllRunNode = (vmsNodeRun)m_vmsObj.getDllRunNode();
 
             isRunning = true;
 
@@ -128,7 +128,7 @@ namespace CallMakeTreeDll
                 {
                     callExe.CloseProgressDialog();
                     string msg = "Warning: モデルファイルがないため、「対話的生成」の場合に再実行はできません。";
-                    ((clsVmsObj)m_vmsObj).printMsgToVMS(ref msg);
+                    m_vmsObj.printMsgToVMS(ref msg);
                     return val;
                 }
                 int ptr = callDllReadReStartCode();
@@ -139,7 +139,7 @@ namespace CallMakeTreeDll
                 }
             }
 
-            ((clsVmsObj)m_vmsObj).runIsOK = true;      //true;
+            m_vmsObj.runIsOK = true;      //true;
 
             m_success = true;
             val = true;
@@ -386,8 +386,8 @@ namespace CallMakeTreeDll
                                                 treeParam.ansFileName, treeParam.smyFileName};
 
             //VMSNode内のinfo----tmpのmsg ver閉じるのを回避→このprocOfVmsMethodを抜けるときにrunIsOK = trueにしておく
-            if ( !((clsVmsObj)m_vmsObj).runIsOK && result != 0)
-                ((clsVmsObj)m_vmsObj).runIsOK = true;
+            if ( !m_vmsObj.runIsOK && result != 0)
+                m_vmsObj.runIsOK = true;
 
             return ret;
         }
@@ -420,7 +420,7 @@ namespace CallMakeTreeDll
                 Array.Resize(ref dsInfo.colNames, 0);
                 Array.Resize(ref dsInfo.colTypes, 0);
 
-                if (!((clsVmsObj)m_vmsObj).getDataSheetInfoByFileName(ref treeParam.fileName, ref dsInfo.nRows, ref dsInfo.nCols, ref colNames, ref colTypes))
+                if (!m_vmsObj.getDataSheetInfoByFileName(ref treeParam.fileName, ref dsInfo.nRows, ref dsInfo.nCols, ref colNames, ref colTypes))
                     return isValid;
                 dsInfo.colNames = (string[])colNames.Clone();
                 dsInfo.colTypes = (short[])colTypes.Clone();
@@ -446,7 +446,7 @@ namespace CallMakeTreeDll
         {
             string selParmKey = "生成方法";
             string selectMethod = "";
-            if (generate == "") ((clsVmsObj)m_vmsObj).readInfoMsg(ref selParmKey, ref selectMethod);
+            if (generate == "") m_vmsObj.readInfoMsg(ref selParmKey, ref selectMethod);
             else selectMethod = generate;
             // Only this exact method string selects interactive mode. Anything else, including a
             // failed read, means automatic.
@@ -618,12 +618,12 @@ namespace CallMakeTreeDll
 
             // Backslashes are turned into forward slashes because every path below is built with
             // "/".
-            treeWorkPlace.systemRoot    = ((clsVmsObj)m_vmsObj).systemRoot.Replace("\\", "/");
-            treeWorkPlace.systemCmd     = ((clsVmsObj)m_vmsObj).systemCmd.Replace("\\", "/");
-            treeWorkPlace.systemIcon    = ((clsVmsObj)m_vmsObj).systemIcon.Replace("\\", "/");
-            treeWorkPlace.systemTemp    = ((clsVmsObj)m_vmsObj).systemTemp.Replace("\\", "/");
-            treeWorkPlace.systemUserRoot= ((clsVmsObj)m_vmsObj).systemUserRoot.Replace("\\", "/");
-            treeWorkPlace.max_memory_size = ((clsVmsObj)m_vmsObj).memory_size;
+            treeWorkPlace.systemRoot    = m_vmsObj.systemRoot.Replace("\\", "/");
+            treeWorkPlace.systemCmd     = m_vmsObj.systemCmd.Replace("\\", "/");
+            treeWorkPlace.systemIcon    = m_vmsObj.systemIcon.Replace("\\", "/");
+            treeWorkPlace.systemTemp    = m_vmsObj.systemTemp.Replace("\\", "/");
+            treeWorkPlace.systemUserRoot= m_vmsObj.systemUserRoot.Replace("\\", "/");
+            treeWorkPlace.max_memory_size = m_vmsObj.memory_size;
             treeWorkPlace.setParFlg = true;
             callExe.setSystemParam(treeWorkPlace.systemTemp, dllResultText, runStopFile, runextStatusFile);
             number_prt_format();
@@ -635,7 +635,7 @@ namespace CallMakeTreeDll
         /// </summary>
         private void setTreeParameters()
         {
-            treeParam.parmFileName = ((clsVmsObj)m_vmsObj).getMyInfoFile().Replace("\\", "/");
+            treeParam.parmFileName = m_vmsObj.getMyInfoFile().Replace("\\", "/");
 
             string setPath = Path.GetDirectoryName(treeParam.parmFileName).Replace("\\", "/");
             string fname = setPath + "/" + Path.GetFileNameWithoutExtension(treeParam.parmFileName);
@@ -644,7 +644,7 @@ namespace CallMakeTreeDll
 
 
 
-            treeParam.fileName = ((clsVmsObj)m_vmsObj).getInputVdtFile(ref md);
+            treeParam.fileName = m_vmsObj.getInputVdtFile(ref md);
             treeParam.dataSheetP = 0;
 
             // The .mod, .tr1 and .smy files sit next to the parameter file and share its base
@@ -653,9 +653,9 @@ namespace CallMakeTreeDll
             treeParam.restartCdFile = fname + ".tr1";
             treeParam.smyFileName = fname + ".smy";
 
-            string tr1path = ((clsVmsObj)m_vmsObj).getOutputVdtFile(ref md);
+            string tr1path = m_vmsObj.getOutputVdtFile(ref md);
 
-            string rpath = ((clsVmsObj)m_vmsObj).getRealVdtPath(ref tr1path);
+            string rpath = m_vmsObj.getRealVdtPath(ref tr1path);
 
             setPath = Path.GetDirectoryName(rpath).Replace("\\", "/");
             fname = setPath + "/" + Path.GetFileNameWithoutExtension(rpath);
@@ -1294,7 +1294,7 @@ namespace CallMakeTreeDll
         {
             int dtShtP = 0;
             int dllResult = 0;
-            int mem_size = ((clsVmsObj)m_vmsObj).memory_size;
+            int mem_size = m_vmsObj.memory_size;
 
 
             //Dll移動
@@ -1387,7 +1387,7 @@ namespace CallMakeTreeDll
 
                     string[] paramKeys = new string[]{"input_vdt_file=", "restart_file=", "result_file=", "max_memory="};
                     string[] paramValue = new string[] {treeParam.fileName, treeParam.restartCdFile, treeParam.ansFileName,
-                                                            ((clsVmsObj)m_vmsObj).memory_size.ToString()};
+                                                            m_vmsObj.memory_size.ToString()};
                     for(int i = 0; i < paramKeys.Length; i++)
                     {
                         sttIdx = allInfo.IndexOf(paramKeys[i]);

@@ -1,4 +1,3 @@
-using prjBextActiveX;
 using VMSDLLNode;
 
 namespace CallMakeTreeDll
@@ -10,7 +9,7 @@ namespace CallMakeTreeDll
         /// </summary>
         void makeDllRunNode()
         {
-            dllRunNode = (vmsNodeRun)((clsVmsObj)m_vmsObj).getDllRunNode();
+            dllRunNode = (vmsNodeRun)m_vmsObj.getDllRunNode();
         }
     }
 }
