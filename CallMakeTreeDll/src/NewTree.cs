@@ -61,8 +61,6 @@ namespace CallMakeTreeDll
         //     メイン処理の前に呼ばれる
         public bool loadObject(clsVmsObj vmsObj)
         {
-            bool val = false;
-
             m_vmsObj = vmsObj;
             m_success = false;
 
@@ -77,9 +75,7 @@ namespace CallMakeTreeDll
             if (!setColInfoFromVdt()) 
                 return false;
 
-            val = true;
-
-            return val;
+            return true;
 
         }
 
@@ -89,8 +85,6 @@ namespace CallMakeTreeDll
         /// </summary>
         public bool run()
         {
-            bool val = false;
-
             loadInfo();
 
             if (!randomForest)
@@ -129,7 +123,7 @@ namespace CallMakeTreeDll
                     callExe.CloseProgressDialog();
                     string msg = "Warning: モデルファイルがないため、「対話的生成」の場合に再実行はできません。";
                     m_vmsObj.printMsgToVMS(ref msg);
-                    return val;
+                    return false;
                 }
                 int ptr = callDllReadReStartCode();
                 if (ptr != 0)
@@ -142,9 +136,8 @@ namespace CallMakeTreeDll
             m_vmsObj.runIsOK = true;      //true;
 
             m_success = true;
-            val = true;
 
-            return val;
+            return true;
         }
         #endregion vmsDLL処理 引数
 
@@ -167,8 +160,7 @@ namespace CallMakeTreeDll
         /// <returns></returns>
         public bool iconCallMethod()
         {
-            bool val = false;
-            return val;
+            return false;
         }
 
         /// <summary>
@@ -189,17 +181,14 @@ namespace CallMakeTreeDll
         {
             string json = "";
             makeModel2JSON();
-            JsonTree jt = jsonTree;
 
             try
             {
                 // Objects are preserved by reference because each node points back to its parent.
                 // Without this the cycle would stop serialisation.
-                Newtonsoft.Json.PreserveReferencesHandling preservereferenceshandling = Newtonsoft.Json.PreserveReferencesHandling.Objects;
-                Newtonsoft.Json.Formatting formatting = Newtonsoft.Json.Formatting.None;
                 Newtonsoft.Json.JsonSerializerSettings jSettings = new Newtonsoft.Json.JsonSerializerSettings();
-                jSettings.PreserveReferencesHandling = preservereferenceshandling;
-                json = Newtonsoft.Json.JsonConvert.SerializeObject(jt, formatting, jSettings);
+                jSettings.PreserveReferencesHandling = Newtonsoft.Json.PreserveReferencesHandling.Objects;
+                json = Newtonsoft.Json.JsonConvert.SerializeObject(jsonTree, Newtonsoft.Json.Formatting.None, jSettings);
                 
             }
             catch (Exception)
@@ -212,9 +201,8 @@ namespace CallMakeTreeDll
         {
             try
             {
-                string s_FileName = treeParam.ansFileName;
                 DTreePrint.DecisionTreePrintForm form = new DTreePrint.DecisionTreePrintForm();
-                form.init(s_FileName, this);
+                form.init(treeParam.ansFileName, this);
                 form.myShow();
                 form.Dispose();
             }
@@ -225,8 +213,7 @@ namespace CallMakeTreeDll
         }
         public string toExcel()
         {
-            string s_result = "";
-            return s_result;
+            return "";
         }
         public object[] getAnsFiles()
         {
@@ -408,8 +395,6 @@ namespace CallMakeTreeDll
         /// <returns></returns>
         private bool setColInfoFromVdt()
         {
-            bool isValid = false;
-
             try
             {
                 //設計書情報から変数名称一覧を取得
@@ -421,7 +406,7 @@ namespace CallMakeTreeDll
                 Array.Resize(ref dsInfo.colTypes, 0);
 
                 if (!m_vmsObj.getDataSheetInfoByFileName(ref treeParam.fileName, ref dsInfo.nRows, ref dsInfo.nCols, ref colNames, ref colTypes))
-                    return isValid;
+                    return false;
                 dsInfo.colNames = (string[])colNames.Clone();
                 dsInfo.colTypes = (short[])colTypes.Clone();
 
@@ -433,10 +418,9 @@ namespace CallMakeTreeDll
             }
             catch
             {
-                return isValid;
+                return false;
             }
-            isValid = true;
-            return isValid;
+            return true;
         }
 
         /// <summary>
@@ -466,7 +450,6 @@ namespace CallMakeTreeDll
         {
             // Old .mod and restart files are deleted first, so that neither is mistaken for output
             // of this run.
-            int ptr = 0;
             if (File.Exists(treeParam.ansFileName))
                 File.Delete(treeParam.ansFileName);
             if (File.Exists(treeParam.restartCdFile))
@@ -494,11 +477,10 @@ namespace CallMakeTreeDll
                                             + "  1. 目的変数に欠損値が含まれている<br>"
                         + "  2. 目的変数に１種類の値しか含まれていない<br>"
                                             + "  3. 全データが欠損である数値列説明変数が含まれている";
-                return ptr;
+                return 0;
 
             }
-            ptr = treeParam.addrOfTree;
-            return ptr;
+            return treeParam.addrOfTree;
         }
 
         /// <summary>
@@ -1260,7 +1242,6 @@ namespace CallMakeTreeDll
         /// <returns>処理結果</returns>
         private int callDeleteIncludedRowsDs(int ds)
         {
-            int result = 0;
             int dllResult = 0;
             //Dll移動
             string back = Environment.CurrentDirectory;
@@ -1280,7 +1261,7 @@ namespace CallMakeTreeDll
             errMsg = callExe.startDllRuning(dllRunNode, ref dllResult, ref dllArgs);
             // Unlike the other wrappers, this takes lngArgs[0] without checking the status or
             // whether the node is still alive.
-            result = ((int[])(dllArgs.lngArgs))[0];
+            int result = ((int[])(dllArgs.lngArgs))[0];
             Directory.SetCurrentDirectory(back);
 
             return result;
@@ -1294,7 +1275,6 @@ namespace CallMakeTreeDll
         {
             int dtShtP = 0;
             int dllResult = 0;
-            int mem_size = m_vmsObj.memory_size;
 
 
             //Dll移動
@@ -1308,7 +1288,7 @@ namespace CallMakeTreeDll
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
-            dllArgs.lngArgs = new int[] { mem_size };
+            dllArgs.lngArgs = new int[] { m_vmsObj.memory_size };
             dllArgs.strArg1 = treeParam.fileName;
             dllArgs.strArg2 = "";
 
@@ -1335,7 +1315,6 @@ namespace CallMakeTreeDll
             int retVal = 0;
             int dllResult = 0;
 
-            int ptr = treeParam.dataSheetP;
             //Dll移動
             string back = Environment.CurrentDirectory;
             Directory.SetCurrentDirectory(treeWorkPlace.systemCmd);
@@ -1347,7 +1326,7 @@ namespace CallMakeTreeDll
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
-            dllArgs.lngArgs = new int[] { ptr };
+            dllArgs.lngArgs = new int[] { treeParam.dataSheetP };
             dllArgs.strArg1 = treeParam.parmFileName;
             dllArgs.strArg2 = "";
 
@@ -1452,11 +1431,7 @@ namespace CallMakeTreeDll
         }
         private bool recvAttachFile(long rcvNo, string[] fromLocalPath, string[] toFileName)
         {
-            bool val = false;
-
-
-            val = true;
-            return val;
+            return true;
         }
 
 
@@ -1613,16 +1588,12 @@ namespace CallMakeTreeDll
                                                     , Microsoft.Office.Interop.Excel.Workbook xlBook
                                                     , Microsoft.Office.Interop.Excel.Worksheet xlSheet, ref string msg)
         {
-            bool isSave = false;
-
-            return isSave;
+            return false;
         }
         private long dumpToExcel(Microsoft.Office.Interop.Excel.Worksheet xlSheet, Microsoft.Office.Interop.Excel.Application xlApp
                                             , long myRow, long myCol)
         {
-            long row = 0;
-
-            return row;
+            return 0;
         }
         #endregion
     }
