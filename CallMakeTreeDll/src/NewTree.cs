@@ -248,7 +248,7 @@ namespace CallMakeTreeDll
             randomForest = false;
 
             object[] ret;
-            int i;
+            int nodeNo;
             string resultFile = "";
 
             switch (operation)
@@ -276,20 +276,20 @@ namespace CallMakeTreeDll
                         callDllTreeModelDisp();
                     break;
                 case 4:
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllSplitAll(i);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllSplitAll(nodeNo);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
                 case 5:
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllSplitNode(i);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllSplitNode(nodeNo);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
                 case 6:
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllMakeNodeLeaf(i);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllMakeNodeLeaf(nodeNo);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
@@ -297,8 +297,8 @@ namespace CallMakeTreeDll
                     // includedDs is reset here and filled by the candidate collection. Operation 8
                     // then reuses it, so 7 must run before 8 on the same node.
                     includedDs = 0;
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllCandiCollect(i, ref includedDs, ref resultFile);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllCandiCollect(nodeNo, ref includedDs, ref resultFile);
                     // The candidate file is removed when collection fails, so a stale list is
                     // never returned.
                     if (result == 0)
@@ -308,16 +308,16 @@ namespace CallMakeTreeDll
                     }
                     break;
                 case 8:
-                    i = Convert.ToInt32(args[1]);
+                    nodeNo = Convert.ToInt32(args[1]);
                     int varNo = Convert.ToInt32(args[2]);
                     string splitDef = Convert.ToString(args[3]);
-                    result = callDllForceSplit(i, varNo, includedDs, splitDef);
+                    result = callDllForceSplit(nodeNo, varNo, includedDs, splitDef);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
                 case 9:
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllMakeNodeLeafInHeight(i);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllMakeNodeLeafInHeight(nodeNo);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
@@ -350,8 +350,8 @@ namespace CallMakeTreeDll
                     }
                     break;
                 case 15:
-                    i = Convert.ToInt32(args[1]);
-                    result = callDllMakeNodeLeafAuto(i);
+                    nodeNo = Convert.ToInt32(args[1]);
+                    result = callDllMakeNodeLeafAuto(nodeNo);
                     if (result != 0)
                         callDllTreeModelDisp();
                     break;
@@ -505,11 +505,11 @@ namespace CallMakeTreeDll
                 using (StreamReader sr = new StreamReader(
                         treeWorkPlace.systemTemp + "/" + dllResultText, System.Text.Encoding.GetEncoding("shift-jis")))
                 {
-                    string restlt = sr.ReadToEnd().TrimEnd();
+                    string resultText = sr.ReadToEnd().TrimEnd();
                     sr.Close();
 
-                    string[] cols = restlt.Split(',');
-                    long exResult = long.Parse(cols[1]); ;
+                    string[] cols = resultText.Split(',');
+                    long exResult = long.Parse(cols[1]);
                     if (exResult == 10)
                     {
                         return hst;
@@ -1443,7 +1443,7 @@ namespace CallMakeTreeDll
         private void number_prt_format()
         {
             int digit = 3;
-            int val = 0;
+            int notation = 0;
             try
             {
                 using (StreamReader sr = new StreamReader(
@@ -1457,8 +1457,8 @@ namespace CallMakeTreeDll
                     digit = int.Parse(str);
                     number_print_format = "%." + digit;
                     str = sr.ReadLine();
-                    val = int.Parse(str);
-                    if (val == 0)
+                    notation = int.Parse(str);
+                    if (notation == 0)
                         number_print_format = number_print_format + "f";
                     else
                         number_print_format = number_print_format + "e";
@@ -1467,7 +1467,7 @@ namespace CallMakeTreeDll
             }
             catch
             {
-                number_print_format = "%." + digit + (val == 0 ? "f" : "e");
+                number_print_format = "%." + digit + (notation == 0 ? "f" : "e");
             }
         }
 
@@ -1480,7 +1480,7 @@ namespace CallMakeTreeDll
         private bool makeModel2JSON()
         {
             bool result = false;
-            string restlt;
+            string line;
             Dictionary<int, string> cndDict = new Dictionary<int, string>();
             Dictionary<int, JsonTree> jsonTreeDict = new Dictionary<int, JsonTree>();
 
@@ -1490,18 +1490,18 @@ namespace CallMakeTreeDll
             {
                 using (StreamReader sr = new StreamReader(treeParam.ansFileName, System.Text.Encoding.GetEncoding("shift-jis")))   //《02062》Shift-JIS
                 {
-                    restlt = sr.ReadLine();
-                    String[] cols = restlt.Split(',');
+                    line = sr.ReadLine();
+                    String[] cols = line.Split(',');
                     string ptrn = cols[0];
                     string tgt = cols[1];
 
                     while (sr.Peek() >= 0)
                     {
-                        restlt = sr.ReadLine();
+                        line = sr.ReadLine();
                         JsonTree node = new JsonTree();
 
 
-                        cols = restlt.Split(',');
+                        cols = line.Split(',');
                         node.id = int.Parse(cols[0]);
                         jsonTreeDict.Add(node.id, node);
 
@@ -1524,8 +1524,8 @@ namespace CallMakeTreeDll
                         node.weight = double.Parse(cols[2]);
                         node.gain = double.Parse(cols[3]);
 
-                        restlt = sr.ReadLine();
-                        cols = restlt.Split(',');
+                        line = sr.ReadLine();
+                        cols = line.Split(',');
 
                         if(cols.Length > 1)
                         {
@@ -1541,8 +1541,8 @@ namespace CallMakeTreeDll
                             node.branchInfo.condition = cndDict[node.parent.id];
                         }
 
-                        restlt = sr.ReadLine();
-                        cols = restlt.Split(',');
+                        line = sr.ReadLine();
+                        cols = line.Split(',');
                         node.name = cols[1];
 
                         if (ptrn == "CATEGORY")
@@ -1562,8 +1562,8 @@ namespace CallMakeTreeDll
                             node.dataInfo.regValue = double.Parse(cols[2]);
                         }
 
-                        restlt = sr.ReadLine();
-                        cols = restlt.Split(',');
+                        line = sr.ReadLine();
+                        cols = line.Split(',');
 
                         if (cols[0] != "Leaf")
                         {
