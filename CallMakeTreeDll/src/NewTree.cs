@@ -714,7 +714,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)1 };
+            dllArgs.intArgs = new Int16[] { 1 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -761,7 +761,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)4 };
+            dllArgs.intArgs = new Int16[] { 4 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -808,7 +808,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)5 };
+            dllArgs.intArgs = new Int16[] { 5 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -848,7 +848,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)6 };
+            dllArgs.intArgs = new Int16[] { 6 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -890,7 +890,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)7 };
+            dllArgs.intArgs = new Int16[] { 7 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 3;
@@ -940,7 +940,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)8 };
+            dllArgs.intArgs = new Int16[] { 8 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 5;
@@ -997,7 +997,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)9 };
+            dllArgs.intArgs = new Int16[] { 9 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -1037,7 +1037,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)10 };
+            dllArgs.intArgs = new Int16[] { 10 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
@@ -1076,7 +1076,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)11 };
+            dllArgs.intArgs = new Int16[] { 11 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
@@ -1135,7 +1135,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)12 };
+            dllArgs.intArgs = new Int16[] { 12 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
@@ -1175,7 +1175,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)15 };
+            dllArgs.intArgs = new Int16[] { 15 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -1210,7 +1210,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)16 };
+            dllArgs.intArgs = new Int16[] { 16 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 2;
@@ -1250,7 +1250,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)18 };
+            dllArgs.intArgs = new Int16[] { 18 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 3;
@@ -1284,7 +1284,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeOperations";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)90 };
+            dllArgs.intArgs = new Int16[] { 90 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
@@ -1322,7 +1322,7 @@ namespace CallMakeTreeDll
             dllArgs.dllPath = treeWorkPlace.systemCmd + "/" + dllName;
             dllArgs.funName = "treeAutoRun1";
             dllArgs.argIntLen = 1;
-            dllArgs.intArgs = new Int16[] { (Int16)0 };
+            dllArgs.intArgs = new Int16[] { 0 };
             dllArgs.argDblLen = 1;
             dllArgs.dblArgs = new Double[] { 0 };
             dllArgs.argLngLen = 1;
