@@ -37,7 +37,6 @@ namespace CallMakeTreeDll
         public string strArg2;      // 渡す文字列その２
     }
 
-    //File 3: treeParam 
     //パラメータファイルと工程データのリストをまとめたもの。
 
     public struct TreeParam
@@ -47,7 +46,7 @@ namespace CallMakeTreeDll
         public string parmFileName; // パラメータファイル名
         public string ansFileName;  // 解析結果ファイル名
         public string restartCdFile;// ユーザー定義関数等のリスタート用ファイル名
-        public string tr1RefPath;   // tr1ファイルが置いてあるフォルダ
+        public string tr1RefPath;   // 参照するtr1ファイルのパス
         public string smyFileName;  // パラメータファイル用の要約ファイル名
         /// <summary>
         /// addrOfTree carries an address as an int, so it holds only 32 bits.
@@ -55,7 +54,6 @@ namespace CallMakeTreeDll
         public int addrOfTree;
     }
 
-    //File 2: tree_W
     //pathfinderProcのサーバー／クライアントのパラメータが入っているWPLACEがオブジェクトに入っている。
 
     public struct TreeWorkPlace
