@@ -174,7 +174,7 @@ namespace VMSToolLib.Util
                 if (!ret)
                 {
                     uint eret = Win32API.GetLastError();
-                    if (eret == 38 || eret == 109)
+                    if (eret == Win32API.ERROR_HANDLE_EOF || eret == 109)
                     {
                         break;
                     }
