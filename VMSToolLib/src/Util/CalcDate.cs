@@ -124,8 +124,7 @@ namespace VMSToolLib.Util
 				while (srUserSection.Peek() >= 0)
 				{
 					sline = srUserSection.ReadLine();
-					string testline=sline;
-					string[] arrLine=testline.Split(',');
+					string[] arrLine=sline.Split(',');
 					// Lines with any other field count, including a name containing a comma, are
 					// skipped. A repeated date keeps the last name read.
 					if (2==arrLine.Length)
@@ -309,8 +308,7 @@ namespace VMSToolLib.Util
 			}
 			else
 			{
-				DateTime dat=date;
-				return (dat.AddMonths(1).Month).ToString();
+				return (date.AddMonths(1).Month).ToString();
 			}
 		}
 		public string calcBasicInfoCloseDay(DateTime date)
@@ -337,8 +335,7 @@ namespace VMSToolLib.Util
 		{
 			// OLE Automation dates count days as a double, so the difference carries the time of
 			// day as a fraction: 36 hours gives 1.5.
-			double dbl=date.ToOADate() -startdt.ToOADate();
-			return dbl;
+			return date.ToOADate() -startdt.ToOADate();
 		}
 
 		public double calcBasicInfoDouble0(DateTime date)
@@ -525,7 +522,7 @@ namespace VMSToolLib.Util
 			}
 			// The days are counted from the last whole month: 2008/3/15 to 2009/2/10 gives 0,10,26.
 			DateTime dateWork = fromDate.AddYears(years).AddMonths(months);
-			TimeSpan span = (TimeSpan)(toDate - dateWork);
+			TimeSpan span = toDate - dateWork;
 			int days = (int)span.TotalDays;
 			if (bMinus)
 			{
@@ -533,8 +530,7 @@ namespace VMSToolLib.Util
 				months = -months;
 				days = -days;
 			}
-			string strRtn = years.ToString() + "," + months.ToString() + "," + days.ToString();
-			return strRtn;
+			return years.ToString() + "," + months.ToString() + "," + days.ToString();
 		}
 
 		public string calcPeriodSecondFullMonth(DateTime fromDate, DateTime toDate)
@@ -569,7 +565,7 @@ namespace VMSToolLib.Util
 				lastMonth = 0;
 			}
 			DateTime dateWork = fromDate.AddYears(firstYear).AddMonths(lastMonth);
-			TimeSpan span = (TimeSpan)(toDate - dateWork);
+			TimeSpan span = toDate - dateWork;
 			int days = (int)span.TotalDays;
 			// The whole years become months here so that only the month total and the days are
 			// returned.
@@ -580,8 +576,7 @@ namespace VMSToolLib.Util
 				lastMonth = -lastMonth;
 				days = -days;
 			}
-			string strRtn = lastMonth.ToString() + "," + days.ToString();
-			return strRtn;
+			return lastMonth.ToString() + "," + days.ToString();
 		}
 
 		public string calcPeriodSecondFullWeek(DateTime fromDate, DateTime toDate)
@@ -595,7 +590,7 @@ namespace VMSToolLib.Util
 				fromDate = toDate;
 				toDate = dayTemp;
 			}
-			TimeSpan span = (TimeSpan)(toDate - fromDate);
+			TimeSpan span = toDate - fromDate;
 			if (bMinus)
 			{
 				long minusWeeks = -((long)span.TotalDays / 7L);
