@@ -1090,14 +1090,12 @@ namespace VMSToolLib.Util
 				if( pi2 != null ) {
 					// A property or field that is not a string makes the cast throw, and the catch
 					// returns null.
-					string s = (string)pi2.GetValue( o, null );
-					return s;
+					return (string)pi2.GetValue( o, null );
 				}
 
 				FieldInfo			fi = typ.GetField( key );
 				if( fi != null ) {
-					string s = (string)fi.GetValue( o );
-					return s;
+					return (string)fi.GetValue( o );
 				}
 			}
 			catch( Exception e ) {
@@ -1769,9 +1767,8 @@ namespace VMSToolLib.Util
 			// "str,str,int" and a single column do not.
 			Regex			r      = new Regex( @"^(int|str|dbl),(int,)*int$" );
 			Match			m      = r.Match( typestr );
-			bool			ret    = m.Success;
 
-			return ret;
+			return m.Success;
 		}
 
 		#region 特定のフォルダに行かなくても適用可能メソッド

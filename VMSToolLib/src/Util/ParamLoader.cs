@@ -103,8 +103,7 @@ namespace VMSToolLib.Util
 		{
 			this.m_key = key;
 			this.m_val = val;
-			MatchObject mo = new MatchObject(EasyMatchObject);
-			return mo;
+			return new MatchObject(EasyMatchObject);
 		}
 		public bool EasyMatchObject(object o)
 		{
@@ -126,8 +125,7 @@ namespace VMSToolLib.Util
 		}
 		public Array LoadCSVParams(string csv, string classfullname, MatchObject match, int tryn)
 		{
-			FileStream fs = null;
-			fs = Func.GetFileStream(csv, 
+			FileStream fs = Func.GetFileStream(csv, 
 				System.IO.FileMode.Open, 
 				System.IO.FileAccess.Read, 
 				System.IO.FileShare.Read,
