@@ -57,35 +57,35 @@ namespace VMSToolLib.Util
 		// functions -------------------------------------------------------
 		public static bool SetRoot(string vmsroot)
 		{
-			bool woo = false;
+			bool envSet = false;
 			if (!VMSRootSet)
 			{
-				woo = SetEnvironmentVariable("ROOTDIR", vmsroot);
-				VMSRootSet = woo;
+				envSet = SetEnvironmentVariable("ROOTDIR", vmsroot);
+				VMSRootSet = envSet;
 			}
 			return VMSRootSet;
 		}
 		public static string[] DataSheet_get_titles(IntPtr p)
 		{
-			int loac = 0;
-			byte[] mb;
-			int tt;
+			int colCount = 0;
+			byte[] titleBuf;
+			int titleLen;
 			string msg;
 			try
 			{
-				DataSheet_num_cols(p, out loac); 
-				if(loac == 0)
+				DataSheet_num_cols(p, out colCount); 
+				if(colCount == 0)
 				{
 					return new string[0];
 				}
-				mb = new Byte[1024*loac];
-				tt = 0;
-				DataSheet_get_line_title(p, mb, 1024*loac, out tt);
-				if(tt == 0)
+				titleBuf = new Byte[1024*colCount];
+				titleLen = 0;
+				DataSheet_get_line_title(p, titleBuf, 1024*colCount, out titleLen);
+				if(titleLen == 0)
 				{
 					return new string[0];
 				}
-				msg = System.Text.Encoding.GetEncoding(932).GetString(mb, 0, tt);
+				msg = System.Text.Encoding.GetEncoding(932).GetString(titleBuf, 0, titleLen);
 				return msg.Split(new char[] {','});
 			}
 			catch(System.Exception )
@@ -96,21 +96,21 @@ namespace VMSToolLib.Util
 		}
 		public static string[] DataSheet_get_string_hash(IntPtr p, int coln)
 		{
-			int tt = 0;
-			byte[] aitaku;
-			int ttt;
+			int bufSize = 0;
+			byte[] attrBuf;
+			int attrLen;
 			string msg;
 			try
 			{
-				DataSheet_get_hash_buf_size(p, coln, out tt);
-				if(tt == 0)
+				DataSheet_get_hash_buf_size(p, coln, out bufSize);
+				if(bufSize == 0)
 				{
 					return new string[0];
 				}
-				aitaku = new Byte[tt+1000];
-				ttt = 0;
-				DataSheet_get_line_attr(p, coln, aitaku, tt+1000, out ttt); 
-				msg = System.Text.Encoding.GetEncoding(932).GetString(aitaku, 0, ttt);
+				attrBuf = new Byte[bufSize+1000];
+				attrLen = 0;
+				DataSheet_get_line_attr(p, coln, attrBuf, bufSize+1000, out attrLen); 
+				msg = System.Text.Encoding.GetEncoding(932).GetString(attrBuf, 0, attrLen);
 				return msg.Split(new char[] {','});
 			}
 			catch(System.Exception )
