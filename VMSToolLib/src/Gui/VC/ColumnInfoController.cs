@@ -147,7 +147,7 @@ namespace VMSToolLib.Gui.VC
 		public VMSToolLib.Gui.Common.SortCompDlg SCDlg;
 		public TextBox AttrTextBox1;
 		
-		int qc0 = 0;
+		int edgeQueryCount = 0;
 		Point mouseDownPoint = Point.Empty;
 		int selectionStart = -1;
 		int selectionLength = -1;
@@ -206,8 +206,7 @@ namespace VMSToolLib.Gui.VC
 			}
 			else
 			{
-				Point p = new Point(e.X, e.Y);
-				mouseDownPoint = p;
+				mouseDownPoint = new Point(e.X, e.Y);
 			}
 			CutText();
 		}
@@ -418,23 +417,23 @@ namespace VMSToolLib.Gui.VC
 			// attribute. This scrolls through text wider than the box.
 			if(pt.X == 0)
 			{
-				qc0++;
-				if( qc0 > 5 && AttrTextBox1.SelectionStart > 0 )
+				edgeQueryCount++;
+				if( edgeQueryCount > 5 && AttrTextBox1.SelectionStart > 0 )
 				{
 					int x2 = GetPrevAttrStart(AttrTextBox1.SelectionStart, AttrTextBox1.Text);
 					AttrTextBox1.SelectionStart = x2;
-					qc0 = 0;
+					edgeQueryCount = 0;
 				}
 			}
 			if(pt.X == rect.Width - 3)
 			{
 				//単位文字長での加速制御
-				qc0++;
-				if(qc0 > 5 && AttrTextBox1.SelectionStart < AttrTextBox1.Text.Length)
+				edgeQueryCount++;
+				if(edgeQueryCount > 5 && AttrTextBox1.SelectionStart < AttrTextBox1.Text.Length)
 				{
 					int x2 = GetNextAttrStart(AttrTextBox1.SelectionStart, AttrTextBox1.Text);
 					AttrTextBox1.SelectionStart = x2;
-					qc0 = 0;
+					edgeQueryCount = 0;
 				}
 			}
 			
