@@ -200,43 +200,35 @@ namespace VMSToolLib.Gui.VC
         private void lst_DrawItem(object sender, DrawItemEventArgs e)
         {
             e.DrawBackground();
-            ListBox lb;
-            lb = (ListBox)sender;
+            ListBox lb = (ListBox)sender;
             //文字色, 背景色の初期値.
-            Color bc;
-            bc = e.BackColor;
-            Color fc;
-            fc = e.ForeColor;
-            Brush br;
-            br = null;    //背景色
-            Brush tbr;
-            tbr = null;   //文字色
+            Color bc = e.BackColor;
+            Color fc = e.ForeColor;
+            Brush br = null;    //背景色
+            Brush tbr = null;   //文字色
             if (e.Index > -1)
             {
                 if ((e.State & DrawItemState.Selected) != DrawItemState.Selected)
                 {
-                    string txt;
-                    txt = (string)lb.Items[e.Index];
-                    bool flg;
-                    bool flg1;
-                    flg = false;
-                    flg1 = true;
+                    string txt = (string)lb.Items[e.Index];
+                    bool listed = false;
+                    bool inSumup = true;
                     // Columns among the modified sumup indices get an azure background and other
                     // cross indices get a lavender one. Origin "0" overrides the background in
                     // either case, and unsaved edits make the text red.
-                    flg = (System.Array.IndexOf(
+                    listed = (System.Array.IndexOf(
                         this.currentColumn.ModifiedSumupIndices, e.Index)
                         >= 0);
-                    if (flg == false)
+                    if (listed == false)
                     {   //ここが0の場合は自分自身の列.
-                        flg1 = false;
-                        flg = (System.Array.IndexOf(
+                        inSumup = false;
+                        listed = (System.Array.IndexOf(
                             this.currentColumn.ModifiedCrossIndices, e.Index)
                             >= 0);
                     }
-                    if (flg)
+                    if (listed)
                     {
-                        if (flg1)
+                        if (inSumup)
                         {   //自分自身も含む.
                             fc = Color.Blue;
                             bc = Color.Azure;
@@ -247,8 +239,7 @@ namespace VMSToolLib.Gui.VC
                     } else {
                         fc = Color.Black;
                     }
-                    int index = e.Index;
-                    SortCompInfo sci = (SortCompInfo)scih[index];
+                    SortCompInfo sci = (SortCompInfo)scih[e.Index];
                     if ((sci != null) && (sci.ColName != ""))
                     {
                         if (sci.IsChanged()) { fc = Color.Red; }
@@ -260,8 +251,7 @@ namespace VMSToolLib.Gui.VC
                     }
                 } else {    // 選択表示.
                     fc = e.ForeColor;
-                    int index = e.Index;
-                    SortCompInfo sci = (SortCompInfo)scih[index];
+                    SortCompInfo sci = (SortCompInfo)scih[e.Index];
                     if ((sci != null) && (sci.ColName != ""))
                     {
                         if (sci.IsChanged()) { fc = Color.Red; }
@@ -288,24 +278,24 @@ namespace VMSToolLib.Gui.VC
         {
             ColumnInfo ci = m_vtc.AnaDataColumns[sumi];
             string dt = ci.VMSUtilType;
-            string ts = (string)m_vtc.typeh[dt];
-            string sai = "";
-            string tmp = "";
-            if (ts == null) {
-                ts = "";
+            string typeName = (string)m_vtc.typeh[dt];
+            string asc = "";
+            string typeText = "";
+            if (typeName == null) {
+                typeName = "";
             }
-            if (ts != "")
+            if (typeName != "")
             {
-                sai = ci.Asc;
-                if (sai != "")
+                asc = ci.Asc;
+                if (asc != "")
                 {
-                    tmp = ts + "(" + sai + ")";
+                    typeText = typeName + "(" + asc + ")";
                 } else {
-                    tmp = ts;
+                    typeText = typeName;
                 }
             }
 
-            SortCompControl.TypeValueTextBox.Text = tmp;
+            SortCompControl.TypeValueTextBox.Text = typeText;
 
             SortCompControl.AttrNameValueLabel.Text = ci.ColName;
 
@@ -573,10 +563,9 @@ namespace VMSToolLib.Gui.VC
         private void CompleteToolBar_ButtonClick(
             object sender, System.Windows.Forms.ToolBarButtonClickEventArgs e)
         {
-            int i;
             // The clicked button becomes the only pushed one, even during index_changing. Only the
             // write to CompleteIndex is skipped in that state.
-            i = SortCompControl.CompleteToolBar.Buttons.IndexOf(e.Button);
+            int i = SortCompControl.CompleteToolBar.Buttons.IndexOf(e.Button);
             SetToolBarButtonBoolProp(
                 SortCompControl.CompleteToolBar, "[" + i.ToString() + "]",
                 "Pushed");
@@ -600,8 +589,7 @@ namespace VMSToolLib.Gui.VC
         private void StringSortToolBar_ButtonClick(
             object sender, System.Windows.Forms.ToolBarButtonClickEventArgs e)
         {
-            int i;
-            i = SortCompControl.StringSortToolBar.Buttons.IndexOf(e.Button);
+            int i = SortCompControl.StringSortToolBar.Buttons.IndexOf(e.Button);
             if (i == 0)
             {
                 this.SortByString();
@@ -646,10 +634,8 @@ namespace VMSToolLib.Gui.VC
         /// <param name="y">文字列.</param>
         public int Compare(object x, object y)
         {
-            string xs;
-            string ys;
-            xs = (string)x;
-            ys = (string)y;
+            string xs = (string)x;
+            string ys = (string)y;
             if (xs.Length == ys.Length)
             {
                 return string.Compare(xs, ys);
@@ -783,8 +769,7 @@ namespace VMSToolLib.Gui.VC
                 return false;
             }
             //再配置する属性値変数の取得.
-            string asort;
-            asort = this.SortCompControl.AttrTextBox1.Text;
+            string asort = this.SortCompControl.AttrTextBox1.Text;
             if (this.SortCompControl.AttrTextBox1.SelectionLength > 0)
             {
                 // With a selection, only the cut-out range is reordered. seli gives the first and
@@ -792,8 +777,7 @@ namespace VMSToolLib.Gui.VC
                 // inside sa.
                 asort = this.AMController.CutText(out seli);
             }
-            string[] sasort;
-            sasort = asort.Split(',');
+            string[] sasort = asort.Split(',');
             if (sasort.Length <= 1)
             {
                 //ソートする必要なし
@@ -805,9 +789,7 @@ namespace VMSToolLib.Gui.VC
             mad(sasort);
             //再配置した属性値をコピー
             int si = 0;
-            int sl = 0;
-            si = 0;
-            sl = sa.Length;
+            int sl = sa.Length;
             for (si = 0; si < sl; si++)
             {
                 // Only positions inside the range are replaced, offset by the range start. For
@@ -827,8 +809,7 @@ namespace VMSToolLib.Gui.VC
             // 値の並びを修正し， 表示を修正.
             this.SortCompControl.AttrTextBox1.Text = asort;
             int sumi = SortCompControl.SumupListBox.SelectedIndex;
-            SortCompInfo sci;
-            sci = (SortCompInfo)scih[sumi];
+            SortCompInfo sci = (SortCompInfo)scih[sumi];
             // Assumes a SortCompInfo already exists for the selected column;
             // SCSumupListBox_SelectedIndexChanged creates one on selection.
             sci.AttrText = SortCompControl.AttrTextBox1.Text;
@@ -843,8 +824,7 @@ namespace VMSToolLib.Gui.VC
         private void AttrChanged(object sender, System.EventArgs e)
         {
             int sumi = SortCompControl.SumupListBox.SelectedIndex;
-            SortCompInfo sci;
-            sci = (SortCompInfo)scih[sumi];
+            SortCompInfo sci = (SortCompInfo)scih[sumi];
             if (sci != null)
             {
                 sci.AttrText = SortCompControl.AttrTextBox1.Text;
@@ -861,8 +841,7 @@ namespace VMSToolLib.Gui.VC
         {
             if (this.index_changing) { return; }
             int sumi = SortCompControl.SumupListBox.SelectedIndex;
-            SortCompInfo sci;
-            sci = (SortCompInfo)scih[sumi];
+            SortCompInfo sci = (SortCompInfo)scih[sumi];
             if (sci != null)
             {
                 sci.AttrText = SortCompControl.AttrTextBox1.Text;
@@ -873,11 +852,9 @@ namespace VMSToolLib.Gui.VC
         private void SortTextBox_TextChanged(object sender, System.EventArgs e)
         {
             if (this.index_changing) { return; }
-            TextBox tb;
-            tb = (TextBox)sender;
+            TextBox tb = (TextBox)sender;
             int sumi = SortCompControl.SumupListBox.SelectedIndex;
-            SortCompInfo sci;
-            sci = (SortCompInfo)scih[sumi];
+            SortCompInfo sci = (SortCompInfo)scih[sumi];
             if (sci == null) { return; }
             if (tb == SortCompControl.SortMinTextBox)
             {
@@ -983,18 +960,16 @@ namespace VMSToolLib.Gui.VC
             Array.Sort(sar);
             a = string.Join(",", sar);
             string[] ret = null;
-            int n5;
-            string s5;
-            n5 = 0;
-            s5 = "";
+            int missingCount = 0;
+            string missingCountText = "";
             if (a != null)
             {   VMSToolLib.Cmd.AttrSorter sorter = new VMSToolLib.Cmd.AttrSorter();
                 ret = sorter.SortAttr(a, attrs);
                 // 2007-03-14:ミスを直す=====================
                 if (ret != null)
-                {   s5 = ret[6];
+                {   missingCountText = ret[6];
                     try
-                    {   n5 = int.Parse(s5);
+                    {   missingCount = int.Parse(missingCountText);
                     } catch (Exception ex_dummy1)
                     {}
                 }
@@ -1100,7 +1075,7 @@ namespace VMSToolLib.Gui.VC
 
             // Index order matches the fill-in toolbar buttons, so CompleteIndex maps directly to a
             // range name here.
-            string[] sccns = new string[] { "Exists", "Range", "ALL", "LeftRange", "RightRange" };
+            string[] completeRanges = new string[] { "Exists", "Range", "ALL", "LeftRange", "RightRange" };
 
             string msg = "";
             string warnmsg = "";
@@ -1132,7 +1107,7 @@ namespace VMSToolLib.Gui.VC
                 sai.SortName = DateTime.Now.ToString() + "@" + System.Environment.MachineName;
                 sai.SortExpect =
                     string.Join("|", sci.AttrText.Split(','));
-                sai.SortCompleteRange = sccns[sci.CompleteIndex];
+                sai.SortCompleteRange = completeRanges[sci.CompleteIndex];
                 // make_graph is set only when the updated column is one of the current column's
                 // pickup indices. It is never reset except in Setup.
                 if (
@@ -1141,8 +1116,7 @@ namespace VMSToolLib.Gui.VC
                 {
                     this.make_graph = true;
                 }
-                bool enableflag = false;
-                enableflag = this.SortCompControl.SortEnableCheckBox.Checked;
+                bool enableflag = this.SortCompControl.SortEnableCheckBox.Checked;
                 m_vtc.UpdateSortComp(sumi, sai, ((enableflag == true) ? "1" : "0"));
                 // The cached entry is dropped before reselecting, so the column reloads as a first
                 // visit and the saved values become the new originals.
@@ -1174,7 +1148,7 @@ namespace VMSToolLib.Gui.VC
                 sainti.SortMaxValue = sci.SortMax;
                 sainti.SortStep = sci.SortStep;
                 sainti.SortFormat = "0";
-                sainti.SortCompleteRange = sccns[sci.CompleteIndex];
+                sainti.SortCompleteRange = completeRanges[sci.CompleteIndex];
                 if (
                     System.Array.IndexOf(
                     this.currentColumn.PickupIndices, sumi) >= 0)
@@ -1260,13 +1234,12 @@ namespace VMSToolLib.Gui.VC
             }
             set
             {
-                bool mode = value;
-                SortCompControl.AttrTextBox1.Enabled = mode;
-                SortCompControl.SortEnableCheckBox.Checked = mode;
+                SortCompControl.AttrTextBox1.Enabled = value;
+                SortCompControl.SortEnableCheckBox.Checked = value;
                 this.SetToolBarButtonBoolProp(
-                    SortCompControl.StringSortToolBar, @"\d", "Enabled", mode, false);
+                    SortCompControl.StringSortToolBar, @"\d", "Enabled", value, false);
                 this.SetToolBarButtonBoolProp(
-                    SortCompControl.CompleteToolBar, @"\d", "Enabled", mode, false);
+                    SortCompControl.CompleteToolBar, @"\d", "Enabled", value, false);
             }
         }//SortEnableMode
         /// <summary>
