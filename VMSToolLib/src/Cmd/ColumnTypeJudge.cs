@@ -24,10 +24,10 @@ namespace VMSToolLib.Cmd
         private const int AscStr = 4;
 
         /// <summary>Array type: int</summary>
-        private const int VDTInt = 1;
+        internal const int VDTInt = 1;
 
         /// <summary>Array type: double</summary>
-        private const int VDTDbl = 2;
+        internal const int VDTDbl = 2;
 
         /// <summary>Order: none</summary>
         private const int OrderNon = 0;
@@ -900,8 +900,7 @@ namespace VMSToolLib.Cmd
             // Result layout, seven '#' fields: kind:type:sorttype # order # distinct count #
             // max～min # date precision # time format # prefix:suffix. Example:
             // "Int:int:int#Asc#5#5～1###:". ToProperty depends on this field count and order.
-            string ret = jj + "#" + ss + "#" + cc + "#" + vv + "#" + tf + "#" + st.TimeFormat + "#" + pp;
-            return ret;
+            return jj + "#" + ss + "#" + cc + "#" + vv + "#" + tf + "#" + st.TimeFormat + "#" + pp;
         }
 
         /// <summary>
@@ -1037,105 +1036,105 @@ namespace VMSToolLib.Cmd
             double dblmin = Double.MaxValue;
             int ymx = 0;
             bool eqflg = false;
-            int localint = 0;
-            int localint1 = 0;
-            int localint2 = 0;
-            int localint3 = 0;
-            int localint4 = 0;
-            double localpmin = 0, localpmax = 0;
+            int intval = 0;
+            int pluscount = 0;
+            int minuscount = 0;
+            int prevint = 0;
+            int ordstate = 0;
+            double dblval = 0, prevdbl = 0;
 
             l = 0;
             for(l = 0; l < len; l++)
             {
                 if(type == VDTInt)
                 {
-                    localint = intar[l];
-                    intobj = hta[localint];
+                    intval = intar[l];
+                    intobj = hta[intval];
                     if(intobj == null){ tmp = 0; }
                     else{ tmp = (int)intobj; }
                     tmp++;
-                    hta[localint] = tmp;
-                    // Localint4 is the order state: 0 first value, 1 second, 2 direction fixed, 3
+                    hta[intval] = tmp;
+                    // The order state: 0 first value, 1 second, 2 direction fixed, 3
                     // mixed. In state 3 no branch matches any more, so the order stays OrderNon.
-                    if(localint4 == 0){ localint4 = 1; }
-                    else if(localint4 == 1)
+                    if(ordstate == 0){ ordstate = 1; }
+                    else if(ordstate == 1)
                     {
-                        if(localint3 < localint)
+                        if(prevint < intval)
                         {
                             ymx = OrderAsc;
-                            localint4 = 2;
+                            ordstate = 2;
                         }
-                        else if(localint3 > localint)
+                        else if(prevint > intval)
                         {
                             ymx = OrderDesc;
-                            localint4 = 2;
+                            ordstate = 2;
                         }
                         else{ eqflg = true; }
                     }
-                    else if(localint4 == 2)
+                    else if(ordstate == 2)
                     {
-                        if(localint3 < localint && ymx != OrderAsc)
+                        if(prevint < intval && ymx != OrderAsc)
                         {
-                            localint4 = 3;
+                            ordstate = 3;
                             ymx = OrderNon;
                         }
-                        else if(localint3 > localint && ymx != OrderDesc)
+                        else if(prevint > intval && ymx != OrderDesc)
                         {
-                            localint4 = 3;
+                            ordstate = 3;
                             ymx = OrderNon;
                         }
-                        else if(localint3 == localint){ eqflg = true; }
+                        else if(prevint == intval){ eqflg = true; }
                     }
-                    localint3 = localint;
-                    if(localint == 0){ lc++; m0p[l] = 0; }
-                    else if(localint > 0){ localint1++; m0p[l] = 1; }
-                    else { localint2++; m0p[l] = -1; }
-                    intmax = System.Math.Max(localint, intmax);
-                    intmin = System.Math.Min(localint, intmin);
+                    prevint = intval;
+                    if(intval == 0){ lc++; m0p[l] = 0; }
+                    else if(intval > 0){ pluscount++; m0p[l] = 1; }
+                    else { minuscount++; m0p[l] = -1; }
+                    intmax = System.Math.Max(intval, intmax);
+                    intmin = System.Math.Min(intval, intmin);
                 }
                 else if(type == VDTDbl)
                 {
-                    localpmin = dblar[l];
-                    intobj = hta[localpmin];
+                    dblval = dblar[l];
+                    intobj = hta[dblval];
                     if(intobj == null){ tmp = 0; }
                     else{ tmp = (int)intobj; }
                     tmp++;
-                    hta[localpmin] = tmp;
-                    if(localint4 == 0){ localint4 = 1; }
-                    else if(localint4 == 1)
+                    hta[dblval] = tmp;
+                    if(ordstate == 0){ ordstate = 1; }
+                    else if(ordstate == 1)
                     {
-                        if(localpmax < localpmin)
+                        if(prevdbl < dblval)
                         {
                             ymx = OrderAsc;
-                            localint4 = 2;
+                            ordstate = 2;
                         }
-                        else if(localpmax > localpmin)
+                        else if(prevdbl > dblval)
                         {
                             ymx = OrderDesc;
-                            localint4 = 2;
+                            ordstate = 2;
                         }
                         else{ eqflg = true; }
                     }
-                    else if(localint4 == 2)
+                    else if(ordstate == 2)
                     {
-                        if(localpmax < localpmin && ymx != OrderAsc)
+                        if(prevdbl < dblval && ymx != OrderAsc)
                         {
-                            localint4 = 3;
+                            ordstate = 3;
                             ymx = OrderNon;
                         }
-                        else if(localpmax > localpmin && ymx != OrderDesc)
+                        else if(prevdbl > dblval && ymx != OrderDesc)
                         {
-                            localint4 = 3;
+                            ordstate = 3;
                             ymx = OrderNon;
                         }
-                        else if(localpmax == localpmin){ eqflg = true; }
+                        else if(prevdbl == dblval){ eqflg = true; }
                     }
-                    localpmax = localpmin;
-                    if(localpmin == 0){ lc++; m0p[l] = 0; }
-                    else if(localpmin > 0){ localint1++; m0p[l] = 1; }
-                    else { localint2++; m0p[l] = -1; }
-                    dblmax = System.Math.Max(localpmin, dblmax);
-                    dblmin = System.Math.Min(localpmin, dblmin);
+                    prevdbl = dblval;
+                    if(dblval == 0){ lc++; m0p[l] = 0; }
+                    else if(dblval > 0){ pluscount++; m0p[l] = 1; }
+                    else { minuscount++; m0p[l] = -1; }
+                    dblmax = System.Math.Max(dblval, dblmax);
+                    dblmin = System.Math.Min(dblval, dblmin);
                 }
             }
             string str = "";
@@ -1157,7 +1156,7 @@ namespace VMSToolLib.Cmd
                 // Int values become an index when no value repeats (l, the full length, equals the
                 // distinct count) and none is negative. Example: {1,2,2,4,5} has 4 distinct
                 // values, so it gives "Int:int:int#Asc:=#4#5～1###:".
-                if(l == lc && localint2 == 0){ str = "Index:int:int"; }
+                if(l == lc && minuscount == 0){ str = "Index:int:int"; }
                 tk = intmax.ToString() + "～" + intmin.ToString();
             }
             else if(type == VDTDbl)
@@ -1224,8 +1223,7 @@ namespace VMSToolLib.Cmd
                 nu[i] = intstr;
             }
             for(i = 0; i < dataline; i++){ pat[i] = pa[line[i]]; num[i] = nu[line[i]]; }
-            string jugc = JudgeStringTypeVDT(line, stra, sumct, st, line.Length, stra.Length, all1, all1l);
-            m_judge = jugc;
+            m_judge = JudgeStringTypeVDT(line, stra, sumct, st, line.Length, stra.Length, all1, all1l);
             return m_judge;
         }
 
@@ -1392,8 +1390,7 @@ namespace VMSToolLib.Cmd
                 jj = "String:str:String";
             }
             if(jj == ""){ jj = "String:str:String"; }
-            string ret = jj + "#" + ss + "#" + cc + "#" + vv + "#" + tf + "#" + st.TimeFormat + "#" + pp;
-            return ret;
+            return jj + "#" + ss + "#" + cc + "#" + vv + "#" + tf + "#" + st.TimeFormat + "#" + pp;
         }
 
         //-- Test --//

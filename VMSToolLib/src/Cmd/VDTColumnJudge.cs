@@ -40,9 +40,9 @@ namespace VMSToolLib.Cmd
 			// Stays -1 when no column qualifies as the default target.
 			fc=-1;
 
-			int titleType=0;
-			int firstCol=-1;
-			bool useFirstColTitleEncode=true;
+			int startCol=0;
+			int removeCol=-1;
+			bool addLineNo=true;
 
 			// Sentinel larger than any real hash size, so the first qualifying column always
 			// replaces it.
@@ -150,8 +150,8 @@ namespace VMSToolLib.Cmd
 										  1,NL);
 
 				columnNameTemp =
-					RenameHeader(useFirstColTitleEncode,
-						columnNameTemp,titleType,firstCol);
+					RenameHeader(addLineNo,
+						columnNameTemp,startCol,removeCol);
 
 				numColumnName = columnNameTemp.Length;
 				columnInfoArray =
@@ -358,7 +358,7 @@ namespace VMSToolLib.Cmd
 					numArray =new Int32 [NL];
 					VDTAPI.DataSheet_get_num_array(handle,0,0,NL,numArray);
 
-					ctj.JudgeVDT(1,numArray,m0p);
+					ctj.JudgeVDT(ColumnTypeJudge.VDTInt,numArray,m0p);
 
 				}
 				else if (columnType[0]==3)//DOUBLE
@@ -367,7 +367,7 @@ namespace VMSToolLib.Cmd
 					dblArray =new Double [NL];
 					VDTAPI.DataSheet_get_dbl_array(handle,0,0,NL,dblArray);
 
-					ctj.JudgeVDT(2,dblArray,m0p);
+					ctj.JudgeVDT(ColumnTypeJudge.VDTDbl,dblArray,m0p);
 				}
 
 				ctj.ToProperty();
