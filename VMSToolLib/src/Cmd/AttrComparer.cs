@@ -63,16 +63,14 @@ namespace VMSToolLib.Cmd
 		/// <returns></returns>
 		public int CompareLine( string x , string y )
 		{
-			string xs = x;
 			string[] xa;
 			string[] ya;
-			string ys = y;
 			string x0, y0; // 項目
 			int xn, yn;    // 件数
 
 			// カンマで分割
-			xa = xs.Split( new char[1] { ',' } );
-			ya = ys.Split( new char[1] { ',' } );
+			xa = x.Split( new char[1] { ',' } );
+			ya = y.Split( new char[1] { ',' } );
 
 			// 項目の取り出し
 			x0 = xa[0];

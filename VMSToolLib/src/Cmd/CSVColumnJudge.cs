@@ -264,7 +264,6 @@ namespace VMSToolLib.Cmd
 			ColumnInfo[] cinfoAll=null;
 			InputFileInfo iinfo=new InputFileInfo();
 
-			int outputEndrm = startrm;
 			int handledCols=0;
 			int ctr=0;
 			long lineCtr=0;
@@ -304,7 +303,7 @@ namespace VMSToolLib.Cmd
 				
 				//2005.03.17 リネーム
 				headers = RenameHeader(lineno,
-					tmpaline,outputEndrm,endrmn);
+					tmpaline,startrm,endrmn);
 				cols=headers.Length;
 
 				tmpOut =String.Join(",", headers);
