@@ -26,7 +26,7 @@ namespace VMSToolLib.Cui
 			ArrayList ret=new ArrayList();
 
 			for(i=0;i<n;i++){
-				ci=(ColumnInfo)cis[i];
+				ci=cis[i];
 				ret.Add(ci.ColName);
 			}
 
@@ -56,7 +56,7 @@ namespace VMSToolLib.Cui
 
 			Hashtable hs=new Hashtable();
 			for(i=0;i<n;i++){
-				ci=(ColumnInfo)cis[i];
+				ci=cis[i];
 				if(ci.Origin!="1"){continue;}
 				if(ci.VMSUtilType=="Index"){continue;}
 				if(ci.VMSUtilType=="Date"){continue;}
@@ -109,8 +109,7 @@ namespace VMSToolLib.Cui
 			// setting when any of its digits is in upactive. A negative or multi-digit recommend
 			// matches per character.
 			Regex re=new Regex("["+upactive+"]");
-			Match m=null;
-			m=re.Match(recommend.ToString());
+			Match m=re.Match(recommend.ToString());
 			if(m.Success){
 				downactive=recommend.ToString();
 			}
@@ -136,10 +135,7 @@ namespace VMSToolLib.Cui
 			if(pis==null){return null;}
 			// Only a single matching entry is used; no match or several matches return null.
 			if(pis.Length!=1){return null;}
-			string sp=pis[0].PrettyRange;
-			string[] split=sp.Split('|');
-
-			return split;
+			return pis[0].PrettyRange.Split('|');
 		}
 
 		/// <summary>
@@ -150,8 +146,7 @@ namespace VMSToolLib.Cui
 		/// <returns></returns>
 		public static string ChangeStringStart(string recommends,string top_period){
 			if(recommends==null){return null;}
-			string remstr=recommends;
-			string[] split=remstr.Split(',');
+			string[] split=recommends.Split(',');
 
 			int n=split.Length;
 			int i=0;
@@ -306,9 +301,6 @@ namespace VMSToolLib.Cui
 			ArrayList alx=new ArrayList();
 			ArrayList aly=new ArrayList();
 
-			ArrayList alxc1=new ArrayList();
-			ArrayList alxhist1=new ArrayList();
-			ArrayList alxfile=new ArrayList();
 			ArrayList alxcol=new ArrayList();
 			ArrayList alxsuf=new ArrayList();
 
@@ -377,19 +369,19 @@ namespace VMSToolLib.Cui
 			n=cris.Length;
 			for(i=0;i<n;i++){
 				str=ci[cris[i]].ColName;
-				alxc1.Insert(0,"\""+str+"\"");
-				alxhist1.Insert(0,"\""+chists[i]+"\"");
+				alyc1.Insert(0,"\""+str+"\"");
+				alyhist1.Insert(0,"\""+chists[i]+"\"");
 				aly.Insert(0,str+chists[i]);
 				alycol.Insert(0,str);
 				alysuf.Insert(0,chists[i]);
 				str=ci[cris[i]].ColFileName;
-				alxfile.Insert(0,str+chists[i]);
+				alyfile.Insert(0,str+chists[i]);
 			}
-			split=(string[])alxc1.ToArray(typeof(string));
+			split=(string[])alyc1.ToArray(typeof(string));
 			ss=String.Join(", ",split);
 			ret["Col2"]=ss;
 
-			split=(string[])alxhist1.ToArray(typeof(string));
+			split=(string[])alyhist1.ToArray(typeof(string));
 			str=String.Join(", ",split);
 			ret["Col2Hist"]=str;
 
@@ -416,7 +408,7 @@ namespace VMSToolLib.Cui
 			str=String.Join(",",split);
 			ret["YCombiAttrColSuffix"]=str;
 
-			split=(string[])alxfile.ToArray(typeof(string));
+			split=(string[])alyfile.ToArray(typeof(string));
 			str=String.Join(",",split);
 			ret["YCombiAttrColFileName"]=str;
 
@@ -424,7 +416,7 @@ namespace VMSToolLib.Cui
 
 			split=(string[])al3.ToArray(typeof(string));
 			s=String.Join("-",split);
-			split=(string[])alxfile.ToArray(typeof(string));
+			split=(string[])alyfile.ToArray(typeof(string));
 			sc=String.Join("-",split);
 
 			str=s+"--"+sc;
@@ -444,8 +436,7 @@ namespace VMSToolLib.Cui
 		/// appear reversed. For example, "a,b" with reca {c} gives "b,a,c" when machOrder is false.
 		/// </summary>
 		public static string MergeRecommends(string recommends, string[] reca, bool machOrder){
-			string one=recommends;
-			string[] split=one.Split(',');
+			string[] split=recommends.Split(',');
 			Hashtable ht=new Hashtable();
 
 			int i=0,ml=0;
@@ -467,9 +458,7 @@ namespace VMSToolLib.Cui
 				}
 			}
 			string[] sss=(string[]) al.ToArray(typeof(string));
-			string ss=String.Join(",",sss);
-
-			return ss;
+			return String.Join(",",sss);
 		}
 
 		public static bool IsNumericColumn(ColumnInfo ci){
@@ -738,8 +727,7 @@ namespace VMSToolLib.Cui
 			for(ai=0;ai<anl;ai++){
 				anap=ana[ai];
 				m=ploader.CreateEasyMatchObject("ColName",anap.ColName);
-				int[] sp=null;
-				sp=ploader.FindParamsIndex(master,m);
+				int[] sp=ploader.FindParamsIndex(master,m);
 				if((sp!=null)&&(sp.Length==1)){
 					mstp=master[sp[0]];
 					// When the analysis entry is marked Gotten, the master's parameters are copied
@@ -771,10 +759,9 @@ namespace VMSToolLib.Cui
 		public static bool UserSetSortName(string sn){
 			if(sn==null){return false;}
 			if(sn==""){return false;}
-			string mark=sn;
 			// Exactly one '@' is required, and the part before it must parse as a date under the
 			// current culture.
-			string[] split=mark.Split('@');
+			string[] split=sn.Split('@');
 			if(split==null){return false;}
 			if(split.Length!=2){return false;}
 
@@ -809,8 +796,7 @@ namespace VMSToolLib.Cui
 			for(ai=0;ai<anl;ai++){
 				anap=ana[ai];
 				m=ploader.CreateEasyMatchObject("ColName",anap.ColName);
-				int[] sp=null;
-				sp=ploader.FindParamsIndex(master,m);
+				int[] sp=ploader.FindParamsIndex(master,m);
 				// The sort name is taken over only for String columns of the same type whose
 				// master has a user-set date-style name and the local one does not. The Used flags
 				// need only Gotten and a matching type.
@@ -843,9 +829,8 @@ namespace VMSToolLib.Cui
 			ParamLoader ploader=new ParamLoader();
 			int[] sp=null;
 			ParamLoader.MatchObject m=null;
-			string s=coln;
 			int i=-1;
-			m=ploader.CreateEasyMatchObject("ColName",s);
+			m=ploader.CreateEasyMatchObject("ColName",coln);
 			sp=ploader.FindParamsIndex(cinfo,m);
 			if((sp!=null)&&(sp.Length==1)){
 				i=sp[0];
@@ -876,7 +861,7 @@ namespace VMSToolLib.Cui
 			icl.CopyTo(sss,0);
 
 			for(i=0;i<sss.Length;i++){
-				string key=(string)sss[i];
+				string key=sss[i];
 				string val=(string)ht[key];
 			}
 
