@@ -1,8 +1,6 @@
 using System;
 
 using VMSToolLib.Util;
-using VMSToolLib.CSV;
-using VMSToolLib.VMSType;
 
 namespace VMSToolLib.Param
 {
