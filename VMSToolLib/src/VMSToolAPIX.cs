@@ -45,8 +45,7 @@ namespace VMSToolLib {
 			} catch(Exception) {
 				return 2;
 			}
-			string tmpinput;
-			tmpinput = Path.Combine(mdir,Path.GetFileName(input));
+			string tmpinput = Path.Combine(mdir,Path.GetFileName(input));
 			// Copies a part of the input into the work directory, taken from position 0 with a
 			// size of 100. A failed copy returns 3 before the engine is started.
 			bool subb = Util.Func.SubFile(input,tmpinput,0,100);
@@ -73,10 +72,8 @@ namespace VMSToolLib {
 			// copy in its own method directory.
 			string iacf = "InputCheckFile="+Path.GetFileName(input);
 			object[] param = new object[]{iacf,vcbp,sys};
-			int err;
-			err = va.Exec(vmsf,mname,execdir,
+			return va.Exec(vmsf,mname,execdir,
 				param,null);
-			return err;
 		}
 		/// <summary>
 		/// Marks every column as chosen and not yet gotten, then rewrites ColumnInfo.csv in place.
@@ -101,8 +98,7 @@ namespace VMSToolLib {
 			} catch(Exception) {
 				return 2;
 			}
-			string tmpcolumninfo;
-			tmpcolumninfo = Path.Combine(mdir,"ColumnInfo.csv");
+			string tmpcolumninfo = Path.Combine(mdir,"ColumnInfo.csv");
 			try {
 				// Copying before rewriting keeps a record of the previous column choices in the
 				// method subdirectory.
@@ -190,7 +186,7 @@ namespace VMSToolLib {
 			// 標準出力ファイル
 			string standardout = "pid00.txt";
 			string vmsout = System.IO.Path.Combine(sys.VMSToolInfoDirectory,standardout);
-			int err = va.Exec(
+			return va.Exec(
 				vmsfpath,
 				ananame,
 				vmsfdir,
@@ -198,7 +194,6 @@ namespace VMSToolLib {
 				null,
 				vmsout
 			);
-			return err;
 		}
 		/// <summary>
 		/// Runs the engine script whose name equals this method's name.
@@ -210,8 +205,7 @@ namespace VMSToolLib {
 		){
 			string		ananame
 				= Util.Func.GetMethodName();
-			int err = CallVMS(sys,prjdir,node,ananame);
-			return err;
+			return CallVMS(sys,prjdir,node,ananame);
 		}
 		static public int CheckVMSToolType1(
 			VMSToolSystem sys,
@@ -220,8 +214,7 @@ namespace VMSToolLib {
 		){
 			string		ananame
 				= Util.Func.GetMethodName();
-			int err = CallVMS(sys,prjdir,node,ananame);
-			return err;
+			return CallVMS(sys,prjdir,node,ananame);
 		}
 		/// <summary>
 		/// Defaults the split-file suffix to .csv.
@@ -397,15 +390,13 @@ namespace VMSToolLib {
 			}
 			if (makeForce) generate = true;
 			if (!generate) return 0;
-			Hashtable param2;
-			param2 = new Hashtable();
+			Hashtable param2 = new Hashtable();
 			param2["TargetColumn"] = coln;
 			// For .vdt input the script is told not to write CSV output.
 			if (suffix==".vdt") {
 				param2["OutCSV"] = "0";
 			}
-			int err = CallVMS(sys,prjdir,node,"Pretty1",param2);
-			return err;
+			return CallVMS(sys,prjdir,node,"Pretty1",param2);
 		}
 		/// <summary>
 		/// Returns 0 without doing any work; nothing under outdir is read or written.
@@ -454,8 +445,7 @@ namespace VMSToolLib {
 			if (coln==null) coln ="";
 			if (coln=="") return 1;
 			Util.ParamLoader			pl				= new Util.ParamLoader();
-			Util.ParamLoader.MatchObject mob			= null;
-			mob = pl.CreateEasyMatchObject("ColName",coln);
+			Util.ParamLoader.MatchObject mob			= pl.CreateEasyMatchObject("ColName",coln);
 			ColumnInfo[] cis = (Param.ColumnInfo[])
 				pl.LoadCSVParams(cinfo,"VMSToolLib.Param.ColumnInfo",mob);
 			if (cis==null) return 2;
@@ -514,10 +504,9 @@ namespace VMSToolLib {
 			VMSToolLib.Cmd.CSVColumnJudge	cj
 				= new VMSToolLib.Cmd.CSVColumnJudge();
 			cj.StatusChecker = statcheck;
-			bool b = false;
 			// Returns 1 when conversion fails. The two directories created above are left in
 			// place.
-			b = cj.TMSAtr2CSV(inatr,
+			bool b = cj.TMSAtr2CSV(inatr,
 				inputcsv,
 				colinfopath,
 				inputfileinfo
@@ -659,10 +648,9 @@ namespace VMSToolLib {
 					string val="";
 					Util.ValueFinder vf = new Util.ValueFinder();
 					while(ie.MoveNext()) {
-						object o = ie.Current;
 						// A key or value in sdic that is not a string throws an
 						// InvalidCastException here.
-						DictionaryEntry de = (DictionaryEntry) o;
+						DictionaryEntry de = (DictionaryEntry) ie.Current;
 						key = (string) de.Key;
 						val = (string) de.Value;
 						vf.SetMember(cis[0],key,val);
@@ -765,8 +753,7 @@ namespace VMSToolLib {
 					string val="";
 					Util.ValueFinder vf = new Util.ValueFinder();
 					while(ie.MoveNext()) {
-						object o = ie.Current;
-						DictionaryEntry de = (DictionaryEntry) o;
+						DictionaryEntry de = (DictionaryEntry) ie.Current;
 						key = (string) de.Key;
 						val = (string) de.Value;
 						vf.SetMember(cis[0],key,val);
@@ -832,8 +819,7 @@ namespace VMSToolLib {
 			param["InputVdtFile"]		= Util.Func.ToVMSPath(ivdtfile);
 			param["OutputCsvFile"]		= Util.Func.ToVMSPath(incsv);
 			param["OutputCsvTypeFile"]	= Util.Func.ToVMSPath(intype);
-			int err =0;
-			err = CallVMS(sys,prjdir,node,"Vdt2Csv",param);
+			int err = CallVMS(sys,prjdir,node,"Vdt2Csv",param);
 			// エラーがない場合,ファイル更新時刻とサイズを記録しておく
 			System.IO.FileInfo invdt = new System.IO.FileInfo(ivdtfile);
 			System.IO.FileInfo inf  = new System.IO.FileInfo(incsv);
@@ -967,8 +953,7 @@ namespace VMSToolLib {
 				err = va.RunCommand(tarpath, param, null, tardir,true);
 			}
 			// ifo コピー
-			string ifobackup="";
-			ifobackup = Path.Combine(sys.VMSToolInfoDirectory,"lastcommand.txt");
+			string ifobackup = Path.Combine(sys.VMSToolInfoDirectory,"lastcommand.txt");
 			string infifo = sys.VMSToolIfoFile;
 			FileInfo infoinfo = null;
 			if (infifo!="") {
@@ -1224,8 +1209,7 @@ namespace VMSToolLib {
 			// 初期のカラム、及び分割したデータを作る
 			VMSToolLib.Cmd.CSVColumnJudge	cj
 				= new VMSToolLib.Cmd.CSVColumnJudge();
-			VMSToolLib.Param.ColumnInfo[] columninfos = null;
-			columninfos = cj.MakeCSVInfo(inputcsv,0,-1,inputcsv1,colinfopath,inputfileinfo,true,rccsv);
+			VMSToolLib.Param.ColumnInfo[] columninfos = cj.MakeCSVInfo(inputcsv,0,-1,inputcsv1,colinfopath,inputfileinfo,true,rccsv);
 			if (columninfos==null) return 1;
 			// 個別outdir間、に設定ファイルをコピー
 			string colinfomem = System.IO.Path.Combine(vmsdir,"ColumnInfo.csv");
@@ -1311,19 +1295,16 @@ namespace VMSToolLib {
 			if (!checkf.Exists) {
 				pe1["UsedDataFile"]				= "";
 			}
-			string tmpvdtfile	= "";
-			string vmstemplate		= "";
-			string vmsfile				= "";
-			tmpvdtfile		= System.IO.Path.Combine(sys.VMSToolInfoDirectory,"VMSFinalScript.vms");
-			vmstemplate		= sys.VMSToolLib;
-			vmsfile			= System.IO.Path.Combine(vmstemplate,"VMSFinal");
+			string scriptfile		= System.IO.Path.Combine(sys.VMSToolInfoDirectory,"VMSFinalScript.vms");
+			string vmstemplate		= sys.VMSToolLib;
+			string vmsfile			= System.IO.Path.Combine(vmstemplate,"VMSFinal");
 			vmsfile			= System.IO.Path.Combine(vmsfile,"VMSFinal.vms");
 			FileInfo check1 = new FileInfo(vmsfile);
 			if (!check1.Exists) {
 				return "";
 			}
 			// Prevents the template from being overwritten by its own expansion.
-			if (tmpvdtfile==vmsfile) {
+			if (scriptfile==vmsfile) {
 				return "";
 			}
 			string	pfullpath			= "";
@@ -1339,10 +1320,10 @@ namespace VMSToolLib {
 											  vcbp,
 											  sys};
 			Util.ParamExpander pe = new Util.ParamExpander();
-			if (!pe.ExpandFile(vmsfile,cparam,tmpvdtfile)) {
+			if (!pe.ExpandFile(vmsfile,cparam,scriptfile)) {
 				return "";
 			}
-			return tmpvdtfile;
+			return scriptfile;
 		}
 		/// <summary>
 		/// Runs MakeInputVDT when input_size.csv is missing, the VDT size changed, or the VDT
@@ -1536,8 +1517,7 @@ namespace VMSToolLib {
 			param["OutputCsvFile"]		= Util.Func.ToVMSPath(incsv);
 			param["OutputCsvTypeFile"]	= Util.Func.ToVMSPath(intype);
 			param["OutputCsv"]			= "0";
-			int err =0;
-			err = CallVMS(sys,prjdir,node,"Vdt2Csv",param);
+			int err = CallVMS(sys,prjdir,node,"Vdt2Csv",param);
 			// エラーがない場合,ファイル更新時刻とサイズを記録しておく
 			System.IO.FileInfo invdt = new System.IO.FileInfo(ivdtfile);
 			System.IO.FileInfo intypef = new System.IO.FileInfo(intype);
@@ -1681,10 +1661,10 @@ namespace VMSToolLib {
 			if (target.Version=="") {
 				makevdt = true;
 			}
-			int[] anaresult = null;
-			int[] nanresult = null;
-			int[] anaposresult = null;
-			int[] analennumresult = null;
+			int[] m0presult = null;
+			int[] patresult = null;
+			int[] lenresult = null;
+			int[] numresult = null;
 			VMSToolLib.Cmd.VDTColumnJudge			cj				= new VMSToolLib.Cmd.VDTColumnJudge();
 			cj.StatusChecker = statcheck;
 			VMSToolLib.Param.ColumnInfo		chgind	= null;
@@ -1703,14 +1683,14 @@ namespace VMSToolLib {
 					sys.VMSSystemUserRoot,
 					colvdtfullfile,
 					target,
-					out anaresult,
-					out nanresult,
-					out anaposresult,
-					out analennumresult
+					out m0presult,
+					out patresult,
+					out lenresult,
+					out numresult
 				);
 				// chgind is used without a null check. A null result from SetupVDT1 throws here.
-				if (analennumresult!=null && chgind.VMSUtilType == "IntStrNA") {
-					VMSToolLib.Util.VDTAPI.DtSheet_make_int1(numpath,target.ColName ?? "",analennumresult,analennumresult.Length);
+				if (numresult!=null && chgind.VMSUtilType == "IntStrNA") {
+					VMSToolLib.Util.VDTAPI.DtSheet_make_int1(numpath,target.ColName ?? "",numresult,numresult.Length);
 				}
 				// 結果更新処理へ
 				if (chgind.VMSUtilType == "Date") {
