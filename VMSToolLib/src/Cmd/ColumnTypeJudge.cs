@@ -186,12 +186,10 @@ namespace VMSToolLib.Cmd
         /// </summary>
         public string Judge()
         {
-            string jg = "";
             // An empty column leaves m_htla with zero keys, so all1l is false.
             if(m_htla.Count == 1){ m_all1l = true; }else{ m_all1l = false; }
-            jg = Judge(m_ala, m_hta, m_htla, m_all1, m_all1l);
-            m_judge = jg;
-            return jg;
+            m_judge = Judge(m_ala, m_hta, m_htla, m_all1, m_all1l);
+            return m_judge;
         }
 
         /// <summary>
@@ -247,7 +245,6 @@ namespace VMSToolLib.Cmd
         /// </summary>
         public string Judge(System.Collections.ArrayList al, System.Collections.Hashtable sumup, System.Collections.Hashtable lhash, bool all1, bool all1l)
         {
-            string jg = "";
             CharType ct  = new CharType(); ct.InitCharType();
             CharType sumct = new CharType(); sumct.InitCharType();
             StringType st = new StringType(); st.InitStringType();
@@ -283,8 +280,7 @@ namespace VMSToolLib.Cmd
             sortstra = (string[])(hal.ToArray(typeof(string)));
             System.Array.Sort(sortstra);
             digit = al.Count;
-            jg = JudgeStringType(al, sumct, st, digit, count, all1, all1l, sortstra);
-            return jg;
+            return JudgeStringType(al, sumct, st, digit, count, all1, all1l, sortstra);
         }
 
         /// <summary>
@@ -1034,7 +1030,7 @@ namespace VMSToolLib.Cmd
             int intmin = int.MaxValue;
             double dblmax = Double.MinValue;
             double dblmin = Double.MaxValue;
-            int ymx = 0;
+            int ord = 0;
             bool eqflg = false;
             int intval = 0;
             int pluscount = 0;
@@ -1061,27 +1057,27 @@ namespace VMSToolLib.Cmd
                     {
                         if(prevint < intval)
                         {
-                            ymx = OrderAsc;
+                            ord = OrderAsc;
                             ordstate = 2;
                         }
                         else if(prevint > intval)
                         {
-                            ymx = OrderDesc;
+                            ord = OrderDesc;
                             ordstate = 2;
                         }
                         else{ eqflg = true; }
                     }
                     else if(ordstate == 2)
                     {
-                        if(prevint < intval && ymx != OrderAsc)
+                        if(prevint < intval && ord != OrderAsc)
                         {
                             ordstate = 3;
-                            ymx = OrderNon;
+                            ord = OrderNon;
                         }
-                        else if(prevint > intval && ymx != OrderDesc)
+                        else if(prevint > intval && ord != OrderDesc)
                         {
                             ordstate = 3;
-                            ymx = OrderNon;
+                            ord = OrderNon;
                         }
                         else if(prevint == intval){ eqflg = true; }
                     }
@@ -1105,27 +1101,27 @@ namespace VMSToolLib.Cmd
                     {
                         if(prevdbl < dblval)
                         {
-                            ymx = OrderAsc;
+                            ord = OrderAsc;
                             ordstate = 2;
                         }
                         else if(prevdbl > dblval)
                         {
-                            ymx = OrderDesc;
+                            ord = OrderDesc;
                             ordstate = 2;
                         }
                         else{ eqflg = true; }
                     }
                     else if(ordstate == 2)
                     {
-                        if(prevdbl < dblval && ymx != OrderAsc)
+                        if(prevdbl < dblval && ord != OrderAsc)
                         {
                             ordstate = 3;
-                            ymx = OrderNon;
+                            ord = OrderNon;
                         }
-                        else if(prevdbl > dblval && ymx != OrderDesc)
+                        else if(prevdbl > dblval && ord != OrderDesc)
                         {
                             ordstate = 3;
-                            ymx = OrderNon;
+                            ord = OrderNon;
                         }
                         else if(prevdbl == dblval){ eqflg = true; }
                     }
@@ -1145,9 +1141,9 @@ namespace VMSToolLib.Cmd
             // Lc counted zeros during the loop but is reused here as the number of distinct
             // values.
             lc = hta.Count;
-            if(ymx == OrderAsc){ op = "Asc"; }
-            else if(ymx == OrderDesc){ op = "Desc"; }
-            else if(ymx == OrderNon){ op = ""; }
+            if(ord == OrderAsc){ op = "Asc"; }
+            else if(ord == OrderDesc){ op = "Desc"; }
+            else if(ord == OrderNon){ op = ""; }
             if(eqflg){ op += ":="; }
             tv = lc.ToString();
             if(type == VDTInt)
