@@ -428,7 +428,7 @@ namespace VMSToolLib.Cmd
 			IntPtr handle1=IntPtr.Zero;
 			IntPtr handle2=IntPtr.Zero;
 
-			int NC=0;
+			int NL=0;
 			Boolean oipok = VDTAPI.SetRoot(vmsroot);
 			if (oipok==false) return null;
 			try
@@ -436,9 +436,9 @@ namespace VMSToolLib.Cmd
 				VDTAPI.DataSheet_new(bufferSize,out handle1);
 				if (handle1==IntPtr.Zero) return null;
 				VDTAPI.DataSheet_read_binary(handle1,Func.ToVMSPath(datef));
-				VDTAPI.DataSheet_num_rows(handle1,out NC);
-				sortColumn = new int [NC];
-				VDTAPI.DataSheet_get_num_array(handle1,0,0,NC,sortColumn);
+				VDTAPI.DataSheet_num_rows(handle1,out NL);
+				sortColumn = new int [NL];
+				VDTAPI.DataSheet_get_num_array(handle1,0,0,NL,sortColumn);
 			}
 			catch(Exception)
 			{
