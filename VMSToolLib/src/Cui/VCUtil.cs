@@ -490,7 +490,7 @@ namespace VMSToolLib.Cui
 				Array.Reverse(split);
 				int i=0,j=0;
 				int n=0;
-				int ss=0;
+				int nrows=0;
 				int l=0;
 				int n1=0;
 				int n2=0;
@@ -503,15 +503,15 @@ namespace VMSToolLib.Cui
 
 				n1=s1.Length;
 				n2=s2.Length;
-				ss=Math.Min(n1,n2);
+				nrows=Math.Min(n1,n2);
 				// At least one data row past the header is needed in both files; a header-only or
 				// empty file returns false.
-				if(ss<=1){return false;}
+				if(nrows<=1){return false;}
 
-				// Row 0 of each file is a header and is copied through as is; rows 1..ss-1 are
+				// Row 0 of each file is a header and is copied through as is; rows 1..nrows-1 are
 				// grouped by the line text of f2, so s1[i] and s2[i] stay paired. Extra rows in
-				// the longer file past ss are dropped.
-				for(i=1;i<ss;i++){
+				// the longer file past nrows are dropped.
+				for(i=1;i<nrows;i++){
 					if(!ht.ContainsKey(s2[i])){
 						ht[s2[i]]=new ArrayList();
 					}
@@ -555,10 +555,10 @@ namespace VMSToolLib.Cui
 						}
 					}
 				}
-				// Every grouped row is emitted exactly once, so the count must equal ss (header
-				// plus ss-1 rows); a mismatch aborts before any output file is written.
-				if(al1.Count!=ss){return false;}
-				if(al2.Count!=ss){return false;}
+				// Every grouped row is emitted exactly once, so the count must equal nrows (header
+				// plus nrows-1 rows); a mismatch aborts before any output file is written.
+				if(al1.Count!=nrows){return false;}
+				if(al2.Count!=nrows){return false;}
 
 				if(!VMSToolLib.Util.Func.Line2File((string[]) al1.ToArray(typeof(string)),f1out)){
 					return false;
@@ -591,7 +591,7 @@ namespace VMSToolLib.Cui
 				string[] split=recom.Split(',');
 				int i=0,j=0;
 				int n=0;
-				int ss=0;
+				int nrows=0;
 				int l=0;
 				int n1=0;
 				int n2=0;
@@ -633,10 +633,10 @@ namespace VMSToolLib.Cui
 
 				n1=s1.Length;
 				n2=s2.Length;
-				ss=Math.Min(n1,n2);
-				if(ss<=1){return false;}
+				nrows=Math.Min(n1,n2);
+				if(nrows<=1){return false;}
 
-				for(i=1;i<ss;i++){
+				for(i=1;i<nrows;i++){
 					if(!ht.ContainsKey(s2[i])){
 						ht[s2[i]]=new ArrayList();
 					}
@@ -675,8 +675,8 @@ namespace VMSToolLib.Cui
 						}
 					}
 				}
-				if(al1.Count!=ss){return false;}
-				if(al2.Count!=ss){return false;}
+				if(al1.Count!=nrows){return false;}
+				if(al2.Count!=nrows){return false;}
 
 				String f1ccsv=f1out+".csv";
 				String f2ccsv=f2out+".csv";
