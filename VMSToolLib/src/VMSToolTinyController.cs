@@ -89,48 +89,48 @@ namespace VMSToolLib
             {
                 sheetname = Path.GetFileNameWithoutExtension(csvfile);
             }
-            // Leading header columns ending in ".Key" are the cross keys. index is the count of
-            // such columns, e.g. header "A.Key,B.Key,n1,n2" gives index 2.
-            string[] strArray = Func.PickupCSVHeader(csvfile);
-            int index = 0;
-            for (int i = strArray.Length; index < i; index++)
+            // Leading header columns ending in ".Key" are the cross keys. keyCount is the count of
+            // such columns, e.g. header "A.Key,B.Key,n1,n2" gives keyCount 2.
+            string[] header = Func.PickupCSVHeader(csvfile);
+            int keyCount = 0;
+            for (int i = header.Length; keyCount < i; keyCount++)
             {
-                if (!strArray[index].EndsWith(".Key"))
+                if (!header[keyCount].EndsWith(".Key"))
                 {
                     break;
                 }
             }
             // Default labels: for a Cross1 table X is the list of key headers and Y the list of
             // value headers. Otherwise they are the first two headers. "リスト" (list) always uses
-            // the first two. If the header has fewer than two columns, strArray[1] throws.
+            // the first two. If the header has fewer than two columns, header[1] throws.
             if ((x == null) || (x == ""))
             {
                 if (cmd == "Cross1")
                 {
-                    x = string.Join(",", strArray, 0, index);
+                    x = string.Join(",", header, 0, keyCount);
                 }
                 else
                 {
-                    x = strArray[0];
+                    x = header[0];
                 }
                 if (rtype == "リスト")
                 {
-                    x = strArray[0];
+                    x = header[0];
                 }
             }
             if ((y == null) || (y == ""))
             {
                 if (cmd == "Cross1")
                 {
-                    y = string.Join(",", strArray, index, strArray.Length - index);
+                    y = string.Join(",", header, keyCount, header.Length - keyCount);
                 }
                 else
                 {
-                    y = strArray[1];
+                    y = header[1];
                 }
                 if (rtype == "リスト")
                 {
-                    y = strArray[1];
+                    y = header[1];
                 }
             }
             try
@@ -153,14 +153,13 @@ namespace VMSToolLib
             Hashtable hashtable = new Hashtable();
             hashtable["InputCsvFile"] = Func.ToVMSPath(this.outcsv);
             hashtable["OutputVdtFile"] = Func.ToVMSPath(str);
-            int num4 = 0;
-            num4 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Csv2Vdt2", hashtable);
-            if (num4 != 0)
+            int ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Csv2Vdt2", hashtable);
+            if (ret != 0)
             {
                 return false;
             }
             string[] attrs = Func.MakeVMSSumupAttribute(attr);
-            flag = Func.MakeVMSTypeFile(strArray, attrs, this.outtype);
+            flag = Func.MakeVMSTypeFile(header, attrs, this.outtype);
             if (!flag)
             {
                 return flag;
@@ -172,13 +171,13 @@ namespace VMSToolLib
             // characters long.
             if (cmd == "Sumup1")
             {
-                x = strArray[0];
-                y = strArray[1];
+                x = header[0];
+                y = header[1];
             }
             else if (((cmd == "Cross1") && (rtype != "リスト")) && (ga.gi != 3))
             {
-                x = strArray[0];
-                y = strArray[0].Substring(0, strArray[0].Length - 4) + ".数";
+                x = header[0];
+                y = header[0].Substring(0, header[0].Length - 4) + ".数";
             }
             else if (((cmd == "Cross1") && (rtype != "リスト")) && (ga.gi == 3))
             {
@@ -204,87 +203,85 @@ namespace VMSToolLib
             {
                 return flag = false;
             }
-            string str5 = "inputx" + dsuffix + ".vdt";
-            string str6 = Path.Combine(this.infodir, str5);
-            string str7 = "inputy" + dsuffix + ".vdt";
-            string str8 = Path.Combine(this.infodir, str7);
-            string str9 = Path.Combine(this.nodedir, "VMSSplit");
+            string groupedXVDTName = "inputx" + dsuffix + ".vdt";
+            string groupedXVDTFile = Path.Combine(this.infodir, groupedXVDTName);
+            string groupedYVDTName = "inputy" + dsuffix + ".vdt";
+            string groupedYVDTFile = Path.Combine(this.infodir, groupedYVDTName);
+            string inputVDTDir = Path.Combine(this.nodedir, "VMSSplit");
             string fNBodyX = (string)paramht["FNBodyX"];
             string xColName = (string)paramht["XColName"];
             string fNBodyY = (string)paramht["FNBodyY"];
             string yColName = (string)paramht["YColName"];
             string inputXName = "input-" + fNBodyX + ".vdt";
-            string str15 = Path.Combine(str9, inputXName);
-            string str16 = "input-" + fNBodyY + ".vdt";
-            string str17 = Path.Combine(str9, str16);
-            string inputVDT1 = str15;
-            string inputVDT2 = str17;
+            string inputXFile = Path.Combine(inputVDTDir, inputXName);
+            string inputYName = "input-" + fNBodyY + ".vdt";
+            string inputYFile = Path.Combine(inputVDTDir, inputYName);
+            string inputVDT1 = inputXFile;
+            string inputVDT2 = inputYFile;
             // Regrouping X: Sumname0 holds the names before trimming and Sumname1 the names after.
             // Group1 maps each value from one to the other into inputx<suffix>.vdt, which then
             // becomes the X input.
             if (otherx)
             {
-                string str19 = "Sumname0-" + fNBodyX + ".csv";
-                string str20 = "Sumname1-" + fNBodyX + ".csv";
-                string fn = Path.Combine(groupDir, str19);
-                string str23 = Path.Combine(groupDir, str20);
-                if (!Func.Line2File(xColName, sumnames, fn))
+                string fromGroupName = "Sumname0-" + fNBodyX + ".csv";
+                string toGroupName = "Sumname1-" + fNBodyX + ".csv";
+                string fromGroupFile = Path.Combine(groupDir, fromGroupName);
+                string toGroupFile = Path.Combine(groupDir, toGroupName);
+                if (!Func.Line2File(xColName, sumnames, fromGroupFile))
                 {
                     return flag = false;
                 }
-                if (!Func.Line2File(xColName, outsumnames, str23))
+                if (!Func.Line2File(xColName, outsumnames, toGroupFile))
                 {
                     return flag = false;
                 }
-                Hashtable hashtable2 = new Hashtable();
-                hashtable2["Input1File"] = Func.ToVMSPath(str15);
-                hashtable2["OutputFile"] = Func.ToVMSPath(str6);
-                hashtable2["FromGroupFile"] = Func.ToVMSPath(fn);
-                hashtable2["ToGroupFile"] = Func.ToVMSPath(str23);
-                int num7 = 0;
-                num7 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Group1", hashtable2);
-                if (num7 != 0)
+                Hashtable htCmdline = new Hashtable();
+                htCmdline["Input1File"] = Func.ToVMSPath(inputXFile);
+                htCmdline["OutputFile"] = Func.ToVMSPath(groupedXVDTFile);
+                htCmdline["FromGroupFile"] = Func.ToVMSPath(fromGroupFile);
+                htCmdline["ToGroupFile"] = Func.ToVMSPath(toGroupFile);
+                int groupRet = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Group1", htCmdline);
+                if (groupRet != 0)
                 {
                     flag = false;
                 }
-                FileInfo info = new FileInfo(str6);
-                if (!info.Exists)
+                FileInfo groupedXInfo = new FileInfo(groupedXVDTFile);
+                if (!groupedXInfo.Exists)
                 {
                     flag = false;
                 }
-                inputVDT1 = str6;
+                inputVDT1 = groupedXVDTFile;
             }
             if (othery)
             {
-                string str25 = "Sumname0-" + fNBodyY + ".csv";
-                string str26 = "Sumname1-" + fNBodyY + ".csv";
-                string str27 = Path.Combine(groupDir, str25);
-                string str30 = Path.Combine(groupDir, str26);
-                if (!Func.Line2File(yColName, crossnames, str27))
+                string fromGroupName = "Sumname0-" + fNBodyY + ".csv";
+                string toGroupName = "Sumname1-" + fNBodyY + ".csv";
+                string fromGroupFile = Path.Combine(groupDir, fromGroupName);
+                string toGroupFile = Path.Combine(groupDir, toGroupName);
+                if (!Func.Line2File(yColName, crossnames, fromGroupFile))
                 {
                     return flag = false;
                 }
-                if (!Func.Line2File(yColName, outcrossnames, str30))
+                if (!Func.Line2File(yColName, outcrossnames, toGroupFile))
                 {
                     return flag = false;
                 }
-                Hashtable hashtable4 = new Hashtable();
-                hashtable4["Input1File"] = Func.ToVMSPath(str17);
-                hashtable4["OutputFile"] = Func.ToVMSPath(str8);
-                hashtable4["FromGroupFile"] = Func.ToVMSPath(str27);
-                hashtable4["ToGroupFile"] = Func.ToVMSPath(str30);
-                int num10 = 0;
-                num10 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Group1", hashtable4);
-                if (num10 != 0)
+                Hashtable htCmdline = new Hashtable();
+                htCmdline["Input1File"] = Func.ToVMSPath(inputYFile);
+                htCmdline["OutputFile"] = Func.ToVMSPath(groupedYVDTFile);
+                htCmdline["FromGroupFile"] = Func.ToVMSPath(fromGroupFile);
+                htCmdline["ToGroupFile"] = Func.ToVMSPath(toGroupFile);
+                int groupRet = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Group1", htCmdline);
+                if (groupRet != 0)
                 {
                     flag = false;
                 }
-                FileInfo info2 = new FileInfo(str8);
-                if (!info2.Exists)
+                FileInfo groupedYInfo = new FileInfo(groupedYVDTFile);
+                if (!groupedYInfo.Exists)
                 {
                     flag = false;
                 }
-                inputVDT2 = str8;
+                inputVDT2 = groupedYVDTFile;
             }
             // For Sumup1 only the regrouped X file matters. For Cross1, any regrouping needs the X
             // and Y files bound again into VMSCat\<dsuffix>.vdt.
@@ -292,16 +289,15 @@ namespace VMSToolLib
             {
                 if (otherx)
                 {
-                    resulth["InputVDTFile"] = str6;
+                    resulth["InputVDTFile"] = groupedXVDTFile;
                 }
             }
             else if ((cmd == "Cross1") && (otherx || othery))
             {
-                int num12 = 0;
-                Hashtable hashtable6 = new Hashtable();
-                hashtable6["Input1"] = Func.ToVMSPath(inputVDT1);
-                hashtable6["Input2"] = Func.ToVMSPath(inputVDT2);
-                hashtable6["Output"] = dsuffix;
+                Hashtable htCmdline = new Hashtable();
+                htCmdline["Input1"] = Func.ToVMSPath(inputVDT1);
+                htCmdline["Input2"] = Func.ToVMSPath(inputVDT2);
+                htCmdline["Output"] = dsuffix;
                 string catDir = Path.Combine(this.nodedir, "VMSCat");
                 try
                 {
@@ -311,13 +307,13 @@ namespace VMSToolLib
                 {
                     return flag = false;
                 }
-                string str38 = Path.Combine(catDir, dsuffix + ".vdt");
-                num12 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "CBind1", hashtable6);
-                if (num12 != 0)
+                string catVDTFile = Path.Combine(catDir, dsuffix + ".vdt");
+                int bindRet = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "CBind1", htCmdline);
+                if (bindRet != 0)
                 {
                     return false;
                 }
-                resulth["InputVDTFile"] = str38;
+                resulth["InputVDTFile"] = catVDTFile;
             }
             // With MakeNumeric, the "-numeric" split file of X must already exist. This method
             // only checks for it and does not create it.
@@ -325,13 +321,13 @@ namespace VMSToolLib
             {
                 fNBodyX = (string)paramht["FNBodyX"];
                 string numericName = "input-" + fNBodyX + "-numeric.vdt";
-                string str40 = Path.Combine(str9, numericName);
-                FileInfo info3 = new FileInfo(str40);
-                if (!info3.Exists)
+                string numericFile = Path.Combine(inputVDTDir, numericName);
+                FileInfo numericInfo = new FileInfo(numericFile);
+                if (!numericInfo.Exists)
                 {
                     flag = false;
                 }
-                resulth["InputModifiedVDTFile"] = str40;
+                resulth["InputModifiedVDTFile"] = numericFile;
             }
             return flag;
         }
@@ -362,35 +358,34 @@ namespace VMSToolLib
             {
                 return flag;
             }
-            string path = Path.Combine(this.nodedir, "VMSCat");
+            string catDir = Path.Combine(this.nodedir, "VMSCat");
             try
             {
-                Directory.CreateDirectory(path);
+                Directory.CreateDirectory(catDir);
             }
             catch (Exception)
             {
                 return flag = false;
             }
-            int num = 0;
             Hashtable hashtable = new Hashtable();
             hashtable["Input1"] = Func.ToVMSPath(csvfile);
             hashtable["Input2"] = Func.ToVMSPath(csvfile2);
             hashtable["Output"] = dsuffix;
-            string str2 = Path.Combine(path, dsuffix + ".vdt");
-            num = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "CBind1", hashtable);
-            if (num != 0)
+            string catVDTFile = Path.Combine(catDir, dsuffix + ".vdt");
+            int ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "CBind1", hashtable);
+            if (ret != 0)
             {
                 return false;
             }
-            FileInfo info = new FileInfo(str2);
+            FileInfo info = new FileInfo(catVDTFile);
             if (!info.Exists)
             {
                 return false;
             }
-            resulth["InputVDTFile"] = str2;
+            resulth["InputVDTFile"] = catVDTFile;
             resulth["OutputCSVFile"] = this.outcsv;
             resulth["OutputOriginalCSVFile"] = csvfile + "|" + csvfile2;
-            resulth["OutputVDTFile"] = str2;
+            resulth["OutputVDTFile"] = catVDTFile;
             string[] names = new string[] { x, y };
             string[] attrs = Func.MakeVMSSumupAttribute(attr + attr2);
             flag = Func.MakeVMSTypeFile(names, attrs, this.outtype);
@@ -406,7 +401,7 @@ namespace VMSToolLib
             }
             resulth["OutputCSVLabelFile"] = this.outlabel;
             hashtable = new Hashtable();
-            hashtable["InputVdtFile"] = Func.ToVMSPath(str2);
+            hashtable["InputVdtFile"] = Func.ToVMSPath(catVDTFile);
             hashtable["OutputCsvFile"] = Func.ToVMSPath(this.outcsv);
             hashtable["OutputCsvTypeFile"] = "";
             if (VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, "Vdt2Csv", hashtable) != 0)
@@ -475,11 +470,10 @@ namespace VMSToolLib
         /// </summary>
         public int Startup()
         {
-            string path = Path.Combine(this.nodedir, "ColumnInfo.csv");
+            string columnInfoFile = Path.Combine(this.nodedir, "ColumnInfo.csv");
             ParamLoader loader = new ParamLoader();
-            this.AnaDataColumns = (ColumnInfo[])loader.LoadCSVParams(path, "VMSToolLib.Param.ColumnInfo");
-            int length = 0;
-            length = this.AnaDataColumns.Length;
+            this.AnaDataColumns = (ColumnInfo[])loader.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
+            int length = this.AnaDataColumns.Length;
             this.SortResults = new AttrSorter.AttrSortResult[length];
             return 0;
         }
