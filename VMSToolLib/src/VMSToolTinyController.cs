@@ -553,7 +553,7 @@ namespace VMSToolLib
             }
             try
             {
-                bool flag3 = false;
+                bool saveColumnInfo = false;
                 int[] modifiedSumupIndices = newca.ModifiedSumupIndices;
                 int[] modifiedCrossIndices = newca.ModifiedCrossIndices;
                 int[] modifiedSumupFixIndices = newca.ModifiedSumupFixIndices;
@@ -588,8 +588,7 @@ namespace VMSToolLib
                     return;
                 }
                 this.making_graph = true;
-                bool flag = true;
-                flag = ga.input_changed;
+                bool inputChanged = ga.input_changed;
                 int gi = ga.gi;
                 int selectedIndex = 0;
                 int xrci = -1;
@@ -642,15 +641,15 @@ namespace VMSToolLib
                 this.SetToolBarButtonBoolProp("GraphToolBar", matchstr, "Enabled");
                 this.SetToolBarButtonBoolProp("GraphToolBar", "[" + gi.ToString() + "]", "Pushed");
                 resulth["OutputGraphType"] = gi.ToString();
-                ColumnInfo info = this.AnaDataColumns[selectedIndex];
-                ColumnInfo info2 = null;
+                ColumnInfo sumupci = this.AnaDataColumns[selectedIndex];
+                ColumnInfo crossci = null;
                 if (xrci >= 0)
                 {
-                    info2 = this.AnaDataColumns[xrci];
+                    crossci = this.AnaDataColumns[xrci];
                 }
-                string vMSUtilType = info.VMSUtilType;
-                string maxValue = info.MaxValue;
-                string minValue = info.MinValue;
+                string vMSUtilType = sumupci.VMSUtilType;
+                string maxValue = sumupci.MaxValue;
+                string minValue = sumupci.MinValue;
                 PrettyJudge judge = new PrettyJudge();
                 string colFileSuffix = "";
                 // Histogram handling only applies to columns that PrettyJudge accepts (range-type
@@ -660,7 +659,7 @@ namespace VMSToolLib
                     // On a graph-type click, an input change, or a changed input, switching to
                     // scatter (4) or index (5) with a single sumup column turns the histogram off.
                     // Any other graph-type click turns it back on.
-                    if (((caller == "GraphToolBar_ButtonClick") || (caller == "InputChanged") || flag) && ((gi == 4) || (gi == 5)) && onlySumup)
+                    if (((caller == "GraphToolBar_ButtonClick") || (caller == "InputChanged") || inputChanged) && ((gi == 4) || (gi == 5)) && onlySumup)
                     {
                         this.SetToolBarButtonBoolProp("GoptToolBar", "[0]", "Pushed", false, false);
                         ga.xhist = false;
@@ -692,8 +691,8 @@ namespace VMSToolLib
                     this.SetToolBarButtonBoolProp("GoptToolBar", "[0]", "Enabled", false, false);
                 }
                 Hashtable paramht = null;
-                ColumnInfo info5 = null;
-                ColumnInfo ci = null;
+                ColumnInfo xci = null;
+                ColumnInfo yci = null;
                 // sumupHists is one shorter than the sumup list because entry 0, the selected
                 // column, takes its suffix from colFileSuffix. Entry j-1 holds the suffix of sumup
                 // column j. The cross and sort-info arrays carry one spare slot.
@@ -758,25 +757,25 @@ namespace VMSToolLib
                     resulth["Return"] = "5";
                     return;
                 }
-                string str13 = "";
+                string numericSuffix = "";
                 // Scatter or index on a numeric-string column with a single sumup column reads the
                 // "-numeric" variant of the split file.
-                if (((gi == 4) || (gi == 5)) && (info.VMSUtilType == "IntStrNA"))
+                if (((gi == 4) || (gi == 5)) && (sumupci.VMSUtilType == "IntStrNA"))
                 {
                     if (onlySumup)
                     {
-                        str13 = "-numeric";
+                        numericSuffix = "-numeric";
                     }
                 }
                 string inputVDTDir = Path.Combine(this.nodedir, "VMSSplit");
-                string inputVDTName = "input-" + info.ColFileName + colFileSuffix + str13 + ".vdt";
-                string str15 = "inputX-" + info.ColFileName + colFileSuffix + str13 + ".vdt";
+                string inputVDTName = "input-" + sumupci.ColFileName + colFileSuffix + numericSuffix + ".vdt";
+                string inputXVDTName = "inputX-" + sumupci.ColFileName + colFileSuffix + numericSuffix + ".vdt";
                 string inputVDTFile = Path.Combine(inputVDTDir, inputVDTName);
-                string inputXVDTFile = Path.Combine(inputVDTDir, str15);
-                string str18 = "";
-                string file = "";
-                string str20 = "";
-                string str21 = "";
+                string inputXVDTFile = Path.Combine(inputVDTDir, inputXVDTName);
+                string input2VDTName = "";
+                string input2VDTFile = "";
+                string inputX2VDTName = "";
+                string inputX2VDTFile = "";
                 string useSuffix = "";
                 // Scatter needs a second (Y) input file. With a single cross column its split file
                 // is used directly. With several, a combined file is created through Combi1 from
@@ -785,23 +784,23 @@ namespace VMSToolLib
                 {
                     if (otherx)
                     {
-                        if (info2.VMSUtilType == "IntStrNA")
+                        if (crossci.VMSUtilType == "IntStrNA")
                         {
                             useSuffix = "-numeric";
                         }
-                        str18 = "input-" + info2.ColFileName + useSuffix + ".vdt";
-                        file = Path.Combine(inputVDTDir, str18);
-                        str20 = "inputX-" + info2.ColFileName + useSuffix + ".vdt";
-                        str21 = Path.Combine(inputVDTDir, str20);
+                        input2VDTName = "input-" + crossci.ColFileName + useSuffix + ".vdt";
+                        input2VDTFile = Path.Combine(inputVDTDir, input2VDTName);
+                        inputX2VDTName = "inputX-" + crossci.ColFileName + useSuffix + ".vdt";
+                        inputX2VDTFile = Path.Combine(inputVDTDir, inputX2VDTName);
                     }
                     else
                     {
-                        string str23 = (string)paramht["FNBodyY"];
-                        str18 = "input-" + str23 + ".vdt";
-                        file = Path.Combine(inputVDTDir, str18);
-                        str20 = "inputX-" + str23 + ".vdt";
-                        str21 = Path.Combine(inputVDTDir, str20);
-                        if (!this.MakeCombinationInputVDT(modifiedCrossIndices, crossHists, this.AnaDataColumns, file))
+                        string fNBodyY = (string)paramht["FNBodyY"];
+                        input2VDTName = "input-" + fNBodyY + ".vdt";
+                        input2VDTFile = Path.Combine(inputVDTDir, input2VDTName);
+                        inputX2VDTName = "inputX-" + fNBodyY + ".vdt";
+                        inputX2VDTFile = Path.Combine(inputVDTDir, inputX2VDTName);
+                        if (!this.MakeCombinationInputVDT(modifiedCrossIndices, crossHists, this.AnaDataColumns, input2VDTFile))
                         {
                             resulth["ErrorMessage"] = "組み合わせ集計に失敗しました。";
                             resulth["Return"] = "6";
@@ -811,42 +810,42 @@ namespace VMSToolLib
                 }
                 else if (gi == 5)
                 {
-                    str18 = "input-Index.vdt";
-                    file = Path.Combine(inputVDTDir, str18);
-                    str20 = "inputX-Index.vdt";
-                    str21 = Path.Combine(inputVDTDir, str20);
+                    input2VDTName = "input-Index.vdt";
+                    input2VDTFile = Path.Combine(inputVDTDir, input2VDTName);
+                    inputX2VDTName = "inputX-Index.vdt";
+                    inputX2VDTFile = Path.Combine(inputVDTDir, inputX2VDTName);
                 }
-                string str24 = (string)paramht["XColName"];
-                string str25 = (string)paramht["YColName"];
-                // info5 describes the X side. A single sumup column uses its own ColumnInfo. A
+                string xColName = (string)paramht["XColName"];
+                string yColName = (string)paramht["YColName"];
+                // xci describes the X side. A single sumup column uses its own ColumnInfo. A
                 // combination gets a synthetic ColumnInfo cached in XYColumnh by combined name, so
                 // its sort and complete choices last between calls in this session, and its Combi
                 // definition is written once, when first created.
                 if (onlySumup)
                 {
-                    info5 = this.AnaDataColumns[modifiedSumupIndices[0]];
+                    xci = this.AnaDataColumns[modifiedSumupIndices[0]];
                 }
-                else if (this.XYColumnh.ContainsKey(str24))
+                else if (this.XYColumnh.ContainsKey(xColName))
                 {
-                    info5 = (ColumnInfo)this.XYColumnh[str24];
+                    xci = (ColumnInfo)this.XYColumnh[xColName];
                 }
                 else
                 {
-                    info5 = new ColumnInfo();
-                    info5.ColName = str24;
-                    info5.ColFileName = (string)paramht["FNBody"];
-                    this.XYColumnh[str24] = info5;
-                    info5.LastModifiedTime = DateTime.Now.ToString();
-                    CombiColumnInfo info6 = new CombiColumnInfo();
-                    info6.ColName = (string)paramht["CombiColName"];
-                    info6.Attr = (string)paramht["CombiAttr"];
-                    info6.AttrCol = (string)paramht["CombiAttrCol"];
-                    info6.AttrColSuffix = (string)paramht["CombiAttrColSuffix"];
-                    info6.AttrColFileName = (string)paramht["CombiAttrColFileName"];
-                    info6.ColFileName = (string)paramht["CombiColFileName"];
-                    string combiName = "Combi-" + info6.ColFileName + ".txt";
+                    xci = new ColumnInfo();
+                    xci.ColName = xColName;
+                    xci.ColFileName = (string)paramht["FNBody"];
+                    this.XYColumnh[xColName] = xci;
+                    xci.LastModifiedTime = DateTime.Now.ToString();
+                    CombiColumnInfo combiInfo = new CombiColumnInfo();
+                    combiInfo.ColName = (string)paramht["CombiColName"];
+                    combiInfo.Attr = (string)paramht["CombiAttr"];
+                    combiInfo.AttrCol = (string)paramht["CombiAttrCol"];
+                    combiInfo.AttrColSuffix = (string)paramht["CombiAttrColSuffix"];
+                    combiInfo.AttrColFileName = (string)paramht["CombiAttrColFileName"];
+                    combiInfo.ColFileName = (string)paramht["CombiColFileName"];
+                    string combiName = "Combi-" + combiInfo.ColFileName + ".txt";
                     string outfilename = Path.Combine(combiDir, combiName);
-                    info6.ToFile(outfilename);
+                    combiInfo.ToFile(outfilename);
                 }
                 // Same caching rule for the Y side: one cross column uses its ColumnInfo, and
                 // several get a cached synthetic entry plus a Combi-*.txt file.
@@ -854,33 +853,33 @@ namespace VMSToolLib
                 {
                     if (otherx)
                     {
-                        ci = this.AnaDataColumns[modifiedCrossIndices[0]];
+                        yci = this.AnaDataColumns[modifiedCrossIndices[0]];
                     }
-                    else if (this.XYColumnh.ContainsKey(str25))
+                    else if (this.XYColumnh.ContainsKey(yColName))
                     {
-                        ci = (ColumnInfo)this.XYColumnh[str25];
+                        yci = (ColumnInfo)this.XYColumnh[yColName];
                     }
                     else
                     {
-                        ci = new ColumnInfo();
-                        ci.ColName = str25;
-                        ci.ColFileName = (string)paramht["FNBodyY"];
-                        ci.LastModifiedTime = DateTime.Now.ToString();
-                        this.XYColumnh[str25] = ci;
-                        CombiColumnInfo info8 = new CombiColumnInfo();
-                        info8.ColName = (string)paramht["YCombiColName"];
-                        info8.Attr = (string)paramht["YCombiAttr"];
-                        info8.AttrCol = (string)paramht["YCombiAttrCol"];
-                        info8.AttrColSuffix = (string)paramht["YCombiAttrColSuffix"];
-                        info8.AttrColFileName = (string)paramht["YCombiAttrColFileName"];
-                        info8.ColFileName = (string)paramht["YCombiColFileName"];
-                        string yCombiName = "Combi-" + info8.ColFileName + ".txt";
-                        string str31 = Path.Combine(combiDir, yCombiName);
-                        info8.ToFile(str31);
+                        yci = new ColumnInfo();
+                        yci.ColName = yColName;
+                        yci.ColFileName = (string)paramht["FNBodyY"];
+                        yci.LastModifiedTime = DateTime.Now.ToString();
+                        this.XYColumnh[yColName] = yci;
+                        CombiColumnInfo yCombiInfo = new CombiColumnInfo();
+                        yCombiInfo.ColName = (string)paramht["YCombiColName"];
+                        yCombiInfo.Attr = (string)paramht["YCombiAttr"];
+                        yCombiInfo.AttrCol = (string)paramht["YCombiAttrCol"];
+                        yCombiInfo.AttrColSuffix = (string)paramht["YCombiAttrColSuffix"];
+                        yCombiInfo.AttrColFileName = (string)paramht["YCombiAttrColFileName"];
+                        yCombiInfo.ColFileName = (string)paramht["YCombiColFileName"];
+                        string yCombiName = "Combi-" + yCombiInfo.ColFileName + ".txt";
+                        string yCombiFile = Path.Combine(combiDir, yCombiName);
+                        yCombiInfo.ToFile(yCombiFile);
                     }
                 }
                 string outputCSVName = "Sumup1-" + fNBody + ".csv";
-                string str33 = "Sumup1X-" + fNBody + ".csv";
+                string outputXCSVName = "Sumup1X-" + fNBody + ".csv";
                 string inputName = "input-" + fNBody + ".vdt";
                 string inputVDT = "";
                 if (xrci >= 0)
@@ -891,16 +890,16 @@ namespace VMSToolLib
                         fNBody = "";
                     }
                     outputCSVName = "Cross1-" + crosstype + "-" + fNBody + ".csv";
-                    str33 = "Cross1X-" + crosstype + "-" + fNBody + ".csv";
+                    outputXCSVName = "Cross1X-" + crosstype + "-" + fNBody + ".csv";
                     inputName = "input-" + fNBody + ".vdt";
                 }
-                string str34 = Path.Combine(this.nodedir, "Sumup1");
+                string outputCSVDir = Path.Combine(this.nodedir, "Sumup1");
                 if (xrci >= 0)
                 {
-                    str34 = Path.Combine(this.nodedir, "Cross1");
+                    outputCSVDir = Path.Combine(this.nodedir, "Cross1");
                 }
-                string outputCSVFile = Path.Combine(str34, outputCSVName);
-                string outputXCSVFile = Path.Combine(str34, str33);
+                string outputCSVFile = Path.Combine(outputCSVDir, outputCSVName);
+                string outputXCSVFile = Path.Combine(outputCSVDir, outputXCSVName);
                 inputVDT = Path.Combine(inputVDTDir, inputName);
                 resulth["InputVDTFile"] = inputVDT;
                 // For scatter and index no tally CSV is built. The split input file stands in as
@@ -909,9 +908,9 @@ namespace VMSToolLib
                 {
                     outputCSVFile = inputVDTFile;
                 }
-                FileInfo info9 = new FileInfo(inputVDTFile);
-                FileInfo info10 = new FileInfo(outputCSVFile);
-                if (!info9.Exists)
+                FileInfo inputVDTInfo = new FileInfo(inputVDTFile);
+                FileInfo outputCSVInfo = new FileInfo(outputCSVFile);
+                if (!inputVDTInfo.Exists)
                 {
                     resulth["ErrorMessage"] = "入力ファイルが存在しません。";
                     resulth["Return"] = "7";
@@ -920,35 +919,35 @@ namespace VMSToolLib
                 // Tallying is redone only when the input is newer than, or as new as, the output.
                 // For example, an input written at 10:00:05 against an output from 10:00:05 is
                 // rerun, because the check uses >=.
-                bool flag11 = false;
-                if (!info10.Exists)
+                bool needSumup = false;
+                if (!outputCSVInfo.Exists)
                 {
-                    flag11 = true;
+                    needSumup = true;
                 }
-                else if (info9.LastWriteTime >= info10.LastWriteTime)
+                else if (inputVDTInfo.LastWriteTime >= outputCSVInfo.LastWriteTime)
                 {
-                    flag11 = true;
+                    needSumup = true;
                 }
                 // Scatter and index never run Sumup1 or Cross1. MakeInput forces a rerun, because
                 // the tally is then based on a different input file.
                 if ((gi == 4) || (gi == 5))
                 {
-                    flag11 = false;
+                    needSumup = false;
                 }
                 if (ga.make_input != "")
                 {
-                    flag11 = true;
+                    needSumup = true;
                 }
                 string vMSCommandName = "Sumup1";
                 if (xrci >= 0)
                 {
                     vMSCommandName = "Cross1";
                 }
-                int num15 = 0;
-                if (flag11)
+                int ret = 0;
+                if (needSumup)
                 {
-                    num15 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, paramht);
-                    if (num15 != 0)
+                    ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, paramht);
+                    if (ret != 0)
                     {
                         this.statcheck.SendStatus("集計に失敗しました。");
                         resulth["ErrorMessage"] = "集計に失敗しました。";
@@ -956,16 +955,16 @@ namespace VMSToolLib
                         return;
                     }
                 }
-                // num15 is nonzero only after a failed call, which has already returned above. So
+                // ret is nonzero only after a failed call, which has already returned above. So
                 // this branch is not reached in the shown flow.
-                if (num15 != 0)
+                if (ret != 0)
                 {
                     resulth["ErrorMessage"] = "集計に失敗しました。";
                     resulth["Return"] = "9";
                     return;
                 }
-                info10 = new FileInfo(outputCSVFile);
-                if (!info10.Exists)
+                outputCSVInfo = new FileInfo(outputCSVFile);
+                if (!outputCSVInfo.Exists)
                 {
                     resulth["ErrorMessage"] = "集計結果が存在しません。";
                     resulth["Return"] = "10";
@@ -977,8 +976,8 @@ namespace VMSToolLib
                 {
                     inputVDTName = "input-" + fNBody + ".vdt";
                     inputVDTFile = Path.Combine(inputVDTDir, inputVDTName);
-                    str15 = "inputX-" + fNBody + ".vdt";
-                    inputXVDTFile = Path.Combine(inputVDTDir, str15);
+                    inputXVDTName = "inputX-" + fNBody + ".vdt";
+                    inputXVDTFile = Path.Combine(inputVDTDir, inputXVDTName);
                     if (!this.MakeCombinationInputVDT(selectedIndex, modifiedSumupFixIndices, colFileSuffix, sumupHists, this.AnaDataColumns, inputVDTFile))
                     {
                         resulth["ErrorMessage"] = "組み合わせ作成に失敗しました。";
@@ -987,154 +986,153 @@ namespace VMSToolLib
                     }
                     outputCSVFile = inputVDTFile;
                 }
-                string[] strArray9 = new string[0];
+                string[] xValues = new string[0];
                 string[] rows = new string[0];
-                int num16 = 0;
+                int rowCount = 0;
                 // rows holds the distinct X values. For normal graphs they come from the tally's
                 // first column. For index they come from the recommended order. Scatter leaves
                 // rows empty, which keeps the axis choice below at its default.
                 if ((gi != 4) && (gi != 5))
                 {
-                    strArray9 = Func.PickupCSVColumn(outputCSVFile, 0);
-                    rows = Func.StringUniq(strArray9);
-                    num16 = rows.Length;
+                    xValues = Func.PickupCSVColumn(outputCSVFile, 0);
+                    rows = Func.StringUniq(xValues);
+                    rowCount = rows.Length;
                 }
                 else if (gi == 5)
                 {
                     string recommends = asr.Recommends;
-                    strArray9 = recommends.Split(new char[] { ',' });
-                    rows = strArray9;
-                    num16 = rows.Length;
+                    xValues = recommends.Split(new char[] { ',' });
+                    rows = xValues;
+                    rowCount = rows.Length;
                 }
                 AttrSorter sorter = new AttrSorter();
                 string useList = string.Join(",", rows);
                 int completeNum = -1;
-                AttrSorter.AttrSortResult result2 = null;
+                AttrSorter.AttrSortResult sortResult = null;
                 // Completion order of priority: the value saved on the column, then (on user
                 // actions, flush or sys_proc) the toolbar value, and finally, on dialog close, the
                 // saved value again. Only a click on the complete toolbar writes the new value
                 // back to the column.
-                if (info5.UsedComplete != "")
+                if (xci.UsedComplete != "")
                 {
                     try
                     {
-                        completeNum = int.Parse(info5.UsedComplete);
+                        completeNum = int.Parse(xci.UsedComplete);
                     }
                     catch (Exception)
                     {
                     }
                 }
-                // flag is ga.input_changed. A call that is neither an input change nor a changed
+                // inputChanged is ga.input_changed. A call that is neither an input change nor a changed
                 // input counts as a user action, so the toolbar values win over the saved ones.
-                if ((((caller != "InputChanged") && !flag) || (caller == "FlushControllerInfo")) || (caller == "sys_proc"))
+                if ((((caller != "InputChanged") && !inputChanged) || (caller == "FlushControllerInfo")) || (caller == "sys_proc"))
                 {
                     completeNum = ga.recommend;
                     if (caller == "CompleteToolBar_ButtonClick")
                     {
-                        info5.UsedComplete = completeNum.ToString();
-                        info5.LastModifiedTime = DateTime.Now.ToString();
-                        flag3 = true;
+                        xci.UsedComplete = completeNum.ToString();
+                        xci.LastModifiedTime = DateTime.Now.ToString();
+                        saveColumnInfo = true;
                     }
                 }
                 if (caller == "CloseButton_Click")
                 {
                     try
                     {
-                        completeNum = int.Parse(info5.UsedComplete);
+                        completeNum = int.Parse(xci.UsedComplete);
                     }
                     catch (Exception)
                     {
                     }
                 }
-                int sortIndex = -1;
-                sortIndex = ga.sort;
+                int sortIndex = ga.sort;
                 // Only the count-based sorts (4 most, 5 fewest) come from the toolbar by default.
                 // Any other value is reset to -1 so the saved or automatic order is used.
                 if ((sortIndex != 4) && (sortIndex != 5))
                 {
                     sortIndex = -1;
                 }
-                if (info5.UsedSort != "")
+                if (xci.UsedSort != "")
                 {
                     try
                     {
-                        sortIndex = int.Parse(info5.UsedSort);
+                        sortIndex = int.Parse(xci.UsedSort);
                     }
                     catch (Exception)
                     {
                     }
                 }
-                if ((((caller != "InputChanged") && !flag) || (caller == "FlushControllerInfo")) || (caller == "sys_proc"))
+                if ((((caller != "InputChanged") && !inputChanged) || (caller == "FlushControllerInfo")) || (caller == "sys_proc"))
                 {
                     sortIndex = ga.sort;
                     // Only sorts 0–3 are saved to the column. The count sorts 4 and 5 apply to
                     // this call only.
                     if ((sortIndex <= 3) && (caller == "SortToolBar_ButtonClick"))
                     {
-                        info5.UsedSort = sortIndex.ToString();
-                        info5.LastModifiedTime = DateTime.Now.ToString();
-                        flag3 = true;
+                        xci.UsedSort = sortIndex.ToString();
+                        xci.LastModifiedTime = DateTime.Now.ToString();
+                        saveColumnInfo = true;
                     }
                 }
                 if (caller == "CloseButton_Click")
                 {
                     try
                     {
-                        sortIndex = int.Parse(info5.UsedSort);
+                        sortIndex = int.Parse(xci.UsedSort);
                     }
                     catch (Exception)
                     {
                     }
                 }
-                // flag5 decides whether GoptToolBar button 4 is available: it is when there are
-                // fixed sumup columns, or, for scatter, two or more cross columns. Then flag5 is
-                // reused as the xkukuri (X grouping) switch passed on as !flag5 to the sorters.
-                bool flag5 = true;
+                // xkukuri first decides whether GoptToolBar button 4 is available: it is when there
+                // are fixed sumup columns, or, for scatter, two or more cross columns. Then it is
+                // reused as the X grouping switch (ga.xkukuri), passed on as !xkukuri to the sorters.
+                bool xkukuri = true;
                 if (modifiedSumupFixIndices.Length > 0)
                 {
-                    flag5 = true;
+                    xkukuri = true;
                 }
                 else
                 {
-                    flag5 = false;
+                    xkukuri = false;
                 }
                 if ((gi == 4) && (modifiedCrossIndices.Length == 1))
                 {
-                    flag5 = false;
+                    xkukuri = false;
                 }
                 else if ((gi == 4) && (modifiedCrossIndices.Length >= 2))
                 {
-                    flag5 = true;
+                    xkukuri = true;
                 }
-                this.SetToolBarButtonBoolProp("GoptToolBar", "[4]", "Enabled", flag5, false);
+                this.SetToolBarButtonBoolProp("GoptToolBar", "[4]", "Enabled", xkukuri, false);
                 if (ga.xkukuri && (modifiedSumupFixIndices.Length > 0))
                 {
-                    flag5 = true;
+                    xkukuri = true;
                 }
                 else
                 {
-                    flag5 = false;
+                    xkukuri = false;
                 }
                 if (gi == 4)
                 {
                     if (ga.xkukuri && (modifiedCrossIndices.Length >= 2))
                     {
-                        flag5 = true;
+                        xkukuri = true;
                     }
                     else
                     {
-                        flag5 = false;
+                        xkukuri = false;
                     }
                 }
-                bool flag6 = false;
+                bool blabel = false;
                 // GoptToolBar button 5 is only for bar (0) and bubble (3). Labels are only applied
                 // for bubble.
                 this.SetToolBarButtonBoolProp("GoptToolBar", "[5]", "Enabled", (gi == 3) || (gi == 0), false);
                 if ((gi == 3) && ga.blabel)
                 {
-                    flag6 = true;
+                    blabel = true;
                 }
-                string str35 = useList;
+                string xRecommends = useList;
                 // The final sort and completion are taken here. A single column uses the
                 // per-column sorter. A combination merges the sort infos of all sumup columns. In
                 // both cases the resulting complete and sort indices replace the values chosen
@@ -1148,29 +1146,29 @@ namespace VMSToolLib
                         resulth["Return"] = "12";
                         return;
                     }
-                    str35 = asr.Recommends;
-                    result2 = asr.Asr;
+                    xRecommends = asr.Recommends;
+                    sortResult = asr.Asr;
                     completeNum = asr.Recommend;
                     sortIndex = asr.SortIndex;
                 }
                 else if (!onlySumup)
                 {
-                    asr = this.GetSortedColumns(modifiedSumupIndices, info5, sumupSortInfos, completeNum, sortIndex, !flag5);
+                    asr = this.GetSortedColumns(modifiedSumupIndices, xci, sumupSortInfos, completeNum, sortIndex, !xkukuri);
                     if (asr == null)
                     {
                         resulth["ErrorMessage"] = "集計に失敗しました。";
                         resulth["Return"] = "13";
                         return;
                     }
-                    str35 = asr.Recommends;
-                    result2 = asr.Asr;
+                    xRecommends = asr.Recommends;
+                    sortResult = asr.Asr;
                     completeNum = asr.Recommend;
                     sortIndex = asr.SortIndex;
                 }
                 // If a stored sort rule was found, every sort button is offered. If not, only the
                 // plain string and count orders (2–5) are. Scatter and index disable sorting
                 // altogether.
-                if ((result2 != null) && result2.Found)
+                if ((sortResult != null) && sortResult.Found)
                 {
                     this.SetToolBarButtonBoolProp("SortToolBar", @"\d", "Enabled");
                     this.SetToolBarButtonBoolProp("SortToolBar", "[" + sortIndex.ToString() + "]", "Pushed");
@@ -1188,19 +1186,19 @@ namespace VMSToolLib
                 // Otherwise it falls back to "none" (button 0) or is disabled.
                 if (onlySumup && (xrci < 0))
                 {
-                    if (result2 == null)
+                    if (sortResult == null)
                     {
                         this.SetToolBarButtonBoolProp("CompleteToolBar", "[0]", "Enabled");
                         this.SetToolBarButtonBoolProp("CompleteToolBar", "[0]", "Pushed");
                     }
                     else
                     {
-                        string[] strArray10 = VCUtil.MakeCompleteToolBarSetting(completeNum, result2.CompletedAttrs, result2.RecommendCompleteType);
-                        this.SetToolBarButtonBoolProp("CompleteToolBar", strArray10[0], "Enabled");
-                        this.SetToolBarButtonBoolProp("CompleteToolBar", strArray10[1], "Pushed");
+                        string[] completeSetting = VCUtil.MakeCompleteToolBarSetting(completeNum, sortResult.CompletedAttrs, sortResult.RecommendCompleteType);
+                        this.SetToolBarButtonBoolProp("CompleteToolBar", completeSetting[0], "Enabled");
+                        this.SetToolBarButtonBoolProp("CompleteToolBar", completeSetting[1], "Pushed");
                     }
                 }
-                else if (result2 != null)
+                else if (sortResult != null)
                 {
                     if (!onlySumup)
                     {
@@ -1209,9 +1207,9 @@ namespace VMSToolLib
                     }
                     else
                     {
-                        string[] strArray11 = VCUtil.MakeCompleteToolBarSetting(completeNum, result2.CompletedAttrs, result2.RecommendCompleteType);
-                        this.SetToolBarButtonBoolProp("CompleteToolBar", strArray11[0], "Enabled");
-                        this.SetToolBarButtonBoolProp("CompleteToolBar", strArray11[1], "Pushed");
+                        string[] completeSetting = VCUtil.MakeCompleteToolBarSetting(completeNum, sortResult.CompletedAttrs, sortResult.RecommendCompleteType);
+                        this.SetToolBarButtonBoolProp("CompleteToolBar", completeSetting[0], "Enabled");
+                        this.SetToolBarButtonBoolProp("CompleteToolBar", completeSetting[1], "Pushed");
                     }
                 }
                 else if (completeNum == 0)
@@ -1228,109 +1226,107 @@ namespace VMSToolLib
                 {
                     this.SetToolBarButtonBoolProp("CompleteToolBar", @"\d", "Enabled", false, false);
                 }
-                string str36 = "";
-                ControllerSortInfo result3 = null;
+                string yRecommends = "";
+                ControllerSortInfo yAsr = null;
                 // The Y order comes from one cross column directly, or from the merged sort infos
                 // of several. For scatter, the X grouping flag is passed, to match the combined Y
                 // file made earlier.
                 if ((xrci >= 0) && otherx)
                 {
-                    result3 = this.GetSortedColumns(xrci, false, -1, -1);
-                    if (result3 == null)
+                    yAsr = this.GetSortedColumns(xrci, false, -1, -1);
+                    if (yAsr == null)
                     {
                         resulth["ErrorMessage"] = "集計に失敗しました。";
                         resulth["Return"] = "14";
                         return;
                     }
-                    str36 = result3.Recommends;
+                    yRecommends = yAsr.Recommends;
                 }
                 else if ((xrci >= 0) && !otherx)
                 {
                     if (gi != 4)
                     {
-                        result3 = this.GetSortedColumns(modifiedCrossIndices, ci, crossSortInfos, -1, -1, false);
+                        yAsr = this.GetSortedColumns(modifiedCrossIndices, yci, crossSortInfos, -1, -1, false);
                     }
                     else
                     {
-                        result3 = this.GetSortedColumns(modifiedCrossIndices, ci, crossSortInfos, -1, -1, !flag5);
+                        yAsr = this.GetSortedColumns(modifiedCrossIndices, yci, crossSortInfos, -1, -1, !xkukuri);
                     }
-                    if (result3 == null)
+                    if (yAsr == null)
                     {
                         resulth["ErrorMessage"] = "集計に失敗しました。";
                         resulth["Return"] = "15";
                         return;
                     }
-                    str36 = result3.Recommends;
+                    yRecommends = yAsr.Recommends;
                 }
-                int topX = -1;
-                int topY = -1;
-                topX = ga.topx;
-                topY = ga.topy;
+                int topX = ga.topx;
+                int topY = ga.topy;
                 int atleastNX = ga.mtx;
                 int atleastNY = ga.mty;
-                string str37 = "/-";
-                string str38 = "/-";
-                int num22 = 0;
-                int num23 = 0;
+                string xTotalLabel = "/-";
+                string yTotalLabel = "/-";
+                int xTotal = 0;
+                int yTotal = 0;
                 // Labels of the form "/N" give the total number of categories per axis. "/-" means
                 // unknown. Scatter and index take N from the column Count values, and a Count that
                 // is not a number leaves the numeric total at 0.
                 if (((gi != 4) && (gi != 5)) && ((asr != null) && (asr.RecommendCount > 0)))
                 {
-                    num22 = asr.RecommendCount;
-                    str37 = "/" + asr.RecommendCount.ToString();
+                    xTotal = asr.RecommendCount;
+                    xTotalLabel = "/" + asr.RecommendCount.ToString();
                 }
                 else if (gi == 4)
                 {
                     try
                     {
-                        num22 = int.Parse(info.Count);
+                        xTotal = int.Parse(sumupci.Count);
                     }
                     catch (Exception)
                     {
                     }
-                    str37 = "/" + info.Count;
+                    xTotalLabel = "/" + sumupci.Count;
                 }
                 else if (gi == 5)
                 {
                     try
                     {
-                        num22 = int.Parse(this.AnaDataColumns[0].Count);
+                        xTotal = int.Parse(this.AnaDataColumns[0].Count);
                     }
                     catch (Exception)
                     {
                     }
-                    str37 = "/" + this.AnaDataColumns[0].Count;
+                    xTotalLabel = "/" + this.AnaDataColumns[0].Count;
                 }
-                if (((((xrci >= 0) && (result3 != null)) && (result3.RecommendCount > 0)) && (gi != 4)) && (gi != 5))
+                if (((((xrci >= 0) && (yAsr != null)) && (yAsr.RecommendCount > 0)) && (gi != 4)) && (gi != 5))
                 {
-                    num23 = result3.RecommendCount;
-                    str38 = "/" + result3.RecommendCount.ToString();
+                    yTotal = yAsr.RecommendCount;
+                    yTotalLabel = "/" + yAsr.RecommendCount.ToString();
                 }
                 else if (gi == 4)
                 {
                     try
                     {
-                        num23 = int.Parse(info2.Count);
+                        yTotal = int.Parse(crossci.Count);
                     }
                     catch (Exception)
                     {
                     }
-                    str38 = "/" + info2.Count;
+                    yTotalLabel = "/" + crossci.Count;
                 }
                 else if (gi == 5)
                 {
                     try
                     {
-                        num23 = int.Parse(info.Count);
+                        yTotal = int.Parse(sumupci.Count);
                     }
                     catch (Exception)
                     {
                     }
-                    str38 = "/" + info.Count;
+                    yTotalLabel = "/" + sumupci.Count;
                 }
-                resulth["OutputXTotalLabel"] = str37;
-                resulth["OutputYTotalLabel"] = str38;
+                resulth["OutputXTotalLabel"] = xTotalLabel;
+                resulth["OutputYTotalLabel"] = yTotalLabel;
                 if ((gi != 4) && (gi != 5))
                 {
                     this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enabled", true, false);
@@ -1339,7 +1335,7 @@ namespace VMSToolLib
                 {
                     this.SetToolBarButtonBoolProp("XCountToolBar", "[0]", "Enabled", false, false);
                 }
-                if (((((xrci >= 0) && (result3 != null)) && (result3.RecommendCount > 0)) && (gi != 4)) && (gi != 5))
+                if (((((xrci >= 0) && (yAsr != null)) && (yAsr.RecommendCount > 0)) && (gi != 4)) && (gi != 5))
                 {
                     this.SetToolBarButtonBoolProp("YCountToolBar", "[0]", "Enabled", true, false);
                 }
@@ -1363,14 +1359,14 @@ namespace VMSToolLib
                         sonotaNames = pat.Split(new char[] { ',' });
                     }
                 }
-                bool flag8 = true;
+                bool gotResult = true;
                 string[] sumupNames = null;
                 string[] sourceArray = null;
-                string str41 = "";
+                string countRecommends = "";
                 string[] outSumNames = null;
                 string[] sumNames = null;
-                int recommendIndex = -1;
-                int num28 = -1;
+                int xMatchCount = -1;
+                int yMatchCount = -1;
                 string[] outCrossNames = null;
                 string[] crossNames = null;
                 // Only bar, line, pie and bubble are processed in rows: sort the rows, trim them,
@@ -1378,12 +1374,12 @@ namespace VMSToolLib
                 if ((gi != 4) && (gi != 5))
                 {
                     string[] source = Func.File2Line(outputCSVFile);
-                    sumupNames = new string[] { str35 };
+                    sumupNames = new string[] { xRecommends };
                     if (source == null)
                     {
-                        flag8 = false;
+                        gotResult = false;
                     }
-                    if (flag8)
+                    if (gotResult)
                     {
                         // An "other" bucket (trailing comma in CountX), an index prefix or
                         // same-width names all make the trimmers keep only summed rows.
@@ -1399,7 +1395,7 @@ namespace VMSToolLib
                         // The rows are put in the recommended X order before trimming, so Top N
                         // means the first N in the shown order, except that TopN also gets the
                         // count-ordered list.
-                        source = sorter.SortRowAttrSumup(source, sumupNames, 1, !flag5);
+                        source = sorter.SortRowAttrSumup(source, sumupNames, 1, !xkukuri);
                         sumNames = Func.PickupCSVColumn(source, 0);
                         if (ga.make_with_index)
                         {
@@ -1407,39 +1403,38 @@ namespace VMSToolLib
                         }
                         else if (ga.make_same_figure)
                         {
-                            outSumNames = Func.MakeSameFigure(sumNames, info.MaxValue, info.SortPrefix, info.SortSuffix);
+                            outSumNames = Func.MakeSameFigure(sumNames, sumupci.MaxValue, sumupci.SortPrefix, sumupci.SortSuffix);
                         }
                         else
                         {
                             outSumNames = Func.PickupCSVColumn(source, 0);
                         }
                         // ctypex comes from the CountX text in MakeGraphArgs. When none is set
-                        // (e.g. "すべて"), every row is kept. recommendIndex receives the number of
+                        // (e.g. "すべて"), every row is kept. xMatchCount receives the number of
                         // matches and is reported as OutputXMatchCount.
                         if (ga.ctypex == "Top")
                         {
-                            source = sorter.TopN(topX, source, asr.MuchOrderRecommends, 1, sumonly, outSumNames, out recommendIndex);
+                            source = sorter.TopN(topX, source, asr.MuchOrderRecommends, 1, sumonly, outSumNames, out xMatchCount);
                         }
                         else if (ga.ctypex == "件以上")
                         {
-                            source = sorter.MoreThanN(atleastNX, source, 1, sumonly, outSumNames, out recommendIndex);
+                            source = sorter.MoreThanN(atleastNX, source, 1, sumonly, outSumNames, out xMatchCount);
                         }
                         else if (ga.ctypex == "Match")
                         {
-                            source = sorter.MatchN(ga.matchx, source, 1, sumonly, outSumNames, out recommendIndex);
+                            source = sorter.MatchN(ga.matchx, source, 1, sumonly, outSumNames, out xMatchCount);
                         }
                         else if (ga.ctypex == "FromTo")
                         {
-                            source = sorter.FromToN(ga.fromx, ga.tox, source, 1, sumonly, outSumNames, out recommendIndex);
+                            source = sorter.FromToN(ga.fromx, ga.tox, source, 1, sumonly, outSumNames, out xMatchCount);
                         }
                         // Pie charts drop rows whose count is zero.
                         if (gi == 2)
                         {
                             source = Func.RemoveCount0(source);
                         }
-                        int val = 0;
-                        string[] strArray16 = Func.PickupCSVColumn(source, 0);
-                        val = Func.GetMaxLength(strArray16);
+                        string[] xNames = Func.PickupCSVColumn(source, 0);
+                        int val = Func.GetMaxLength(xNames);
                         // The width is kept at 1 or more, even when all names are empty.
                         if (val == 0)
                         {
@@ -1454,104 +1449,102 @@ namespace VMSToolLib
                             source = Func.TransCSV(source);
                             // The Y names in the transposed file carry the prefix "<YColName>." so
                             // the recommended list is prefixed the same way before it is matched.
-                            string colname = VCUtil.ChangeStringStart(str36, str25 + ".");
-                            source = sorter.SortRowAttrSumup(source, new string[] { colname }, sumupNames.Length, !flag5);
-                            string otherString = VCUtil.ChangeStringStart(result3.MuchOrderRecommends, str25 + ".");
+                            string colname = VCUtil.ChangeStringStart(yRecommends, yColName + ".");
+                            source = sorter.SortRowAttrSumup(source, new string[] { colname }, sumupNames.Length, !xkukuri);
+                            string otherString = VCUtil.ChangeStringStart(yAsr.MuchOrderRecommends, yColName + ".");
                             crossNames = Func.PickupCSVColumn(source, 0);
                             outCrossNames = Func.PickupCSVColumn(source, 0);
                             if (ga.ctypey == "Top")
                             {
-                                source = sorter.TopN(topY, source, otherString, 1, ga.othery, outCrossNames, out num28);
+                                source = sorter.TopN(topY, source, otherString, 1, ga.othery, outCrossNames, out yMatchCount);
                             }
                             else if (ga.ctypey == "件以上")
                             {
-                                source = sorter.MoreThanN(atleastNY, source, 1, ga.othery, outCrossNames, out num28);
+                                source = sorter.MoreThanN(atleastNY, source, 1, ga.othery, outCrossNames, out yMatchCount);
                             }
                             else if (ga.ctypey == "Match")
                             {
-                                source = sorter.MatchN(ga.matchy, source, 1, ga.othery, outCrossNames, out num28);
+                                source = sorter.MatchN(ga.matchy, source, 1, ga.othery, outCrossNames, out yMatchCount);
                             }
                             else if (ga.ctypey == "FromTo")
                             {
-                                source = sorter.FromToN(ga.fromy, ga.toy, source, 1, ga.othery, outCrossNames, out num28);
+                                source = sorter.FromToN(ga.fromy, ga.toy, source, 1, ga.othery, outCrossNames, out yMatchCount);
                             }
-                            string str47 = str25 + ".";
-                            int num29 = 0;
-                            int num30 = 0;
-                            string[] strArray17 = Func.PickupCSVColumn(source, 0);
-                            num29 = Func.GetMaxLength(strArray17);
-                            if (num29 == 0)
+                            string yPrefix = yColName + ".";
+                            string[] yNames = Func.PickupCSVColumn(source, 0);
+                            int yMaxLength = Func.GetMaxLength(yNames);
+                            if (yMaxLength == 0)
                             {
-                                num29 = 1;
+                                yMaxLength = 1;
                             }
-                            num30 = num29;
+                            int lMaxLength = yMaxLength;
                             // The Y width leaves out the "<YColName>." prefix. For example, with
                             // YColName "Age", "Age.20s" is 7 characters long, minus 4 gives 3. The
                             // L width keeps the full length.
-                            if (num29 > str47.Length)
+                            if (yMaxLength > yPrefix.Length)
                             {
-                                num29 -= str47.Length;
+                                yMaxLength -= yPrefix.Length;
                             }
-                            resulth["OutputYMaxLength"] = num29.ToString();
-                            resulth["OutputLMaxLength"] = num30.ToString();
+                            resulth["OutputYMaxLength"] = yMaxLength.ToString();
+                            resulth["OutputLMaxLength"] = lMaxLength.ToString();
                             source = Func.TransCSV(source);
-                            VCUtil.RemoveStringStart(crossNames, str25 + ".");
-                            VCUtil.RemoveStringStart(outCrossNames, str25 + ".");
+                            VCUtil.RemoveStringStart(crossNames, yColName + ".");
+                            VCUtil.RemoveStringStart(outCrossNames, yColName + ".");
                             // With a count sort, the columns are reordered by total count after
                             // transposing back. The "other" values are moved by SortSonotaN.
                             if ((sortIndex == 4) || (sortIndex == 5))
                             {
                                 sourceArray = sorter.SortByCount(source, true, sortIndex == 4);
                                 sourceArray = sorter.SortSonotaN(modifiedSumupIndices.Length, sourceArray, sonotaNames);
-                                str41 = string.Join(",", sourceArray);
-                                string[] strArray18 = new string[1];
-                                strArray18[0] = str41;
-                                source = sorter.SortRowAttrSumup(source, strArray18, 1, !flag5);
+                                countRecommends = string.Join(",", sourceArray);
+                                string[] countSumupNames = new string[1];
+                                countSumupNames[0] = countRecommends;
+                                source = sorter.SortRowAttrSumup(source, countSumupNames, 1, !xkukuri);
                             }
                         }
                     }
-                    flag8 = Func.Line2File(source, outputXCSVFile);
+                    gotResult = Func.Line2File(source, outputXCSVFile);
                 }
                 else if (gi == 300)
                 {
                     if (xrci >= 0)
                     {
-                        string[] sourceArray2 = Func.File2Line(outputCSVFile);
-                        if (sourceArray2 != null)
+                        string[] source = Func.File2Line(outputCSVFile);
+                        if (source != null)
                         {
-                            string[] strArray13 = str36.Split(new char[] { ',' });
-                            Array.Reverse(strArray13);
-                            str36 = string.Join(",", strArray13);
-                            sourceArray2 = sorter.SortRowAttrSumup(sourceArray2, new string[] { str35, str36 }, 1, !flag5);
-                            flag8 = Func.Line2File(sourceArray2, outputXCSVFile);
+                            string[] yOrder = yRecommends.Split(new char[] { ',' });
+                            Array.Reverse(yOrder);
+                            yRecommends = string.Join(",", yOrder);
+                            source = sorter.SortRowAttrSumup(source, new string[] { xRecommends, yRecommends }, 1, !xkukuri);
+                            gotResult = Func.Line2File(source, outputXCSVFile);
                         }
                     }
                     else
                     {
-                        flag8 = sorter.SortRowAttrSumup(outputCSVFile, outputXCSVFile, str35, true);
+                        gotResult = sorter.SortRowAttrSumup(outputCSVFile, outputXCSVFile, xRecommends, true);
                     }
                 }
                 else
                 {
                     outputXCSVFile = outputCSVFile;
                 }
-                if (!flag8)
+                if (!gotResult)
                 {
                     resulth["ErrorMessage"] = "集計結果の取得に失敗しました。";
                     resulth["Return"] = "16";
                     return;
                 }
                 // Scatter: a non-numeric single Y, or any combined Y, is turned into "X" files in
-                // which each category is mapped through the recommended order str36, so that
+                // which each category is mapped through the recommended order yRecommends, so that
                 // categories can be plotted as positions.
                 if (gi == 4)
                 {
-                    if ((otherx && !VCUtil.IsNumericColumn(info2)) || (modifiedCrossIndices.Length >= 2))
+                    if ((otherx && !VCUtil.IsNumericColumn(crossci)) || (modifiedCrossIndices.Length >= 2))
                     {
-                        VCUtil.MakeInputXVDT(inputVDTFile, inputXVDTFile, file, str21, str36);
+                        VCUtil.MakeInputXVDT(inputVDTFile, inputXVDTFile, input2VDTFile, inputX2VDTFile, yRecommends);
                         inputVDTFile = inputXVDTFile;
-                        file = str21;
-                        int val = Func.GetMaxLength(str36);
+                        input2VDTFile = inputX2VDTFile;
+                        int val = Func.GetMaxLength(yRecommends);
                         if (val == 0)
                         {
                             val = 1;
@@ -1562,33 +1555,33 @@ namespace VMSToolLib
                 else if (gi == 5)
                 {
                     // Index: a non-numeric X, an X shown as histogram bins, or a combined X is
-                    // mapped the same way through its recommended order str35.
-                    if ((onlySumup && !VCUtil.IsNumericColumn(info)) || ((onlySumup && VCUtil.IsNumericColumn(info) && (colFileSuffix != "")) || (modifiedSumupIndices.Length >= 2)))
+                    // mapped the same way through its recommended order xRecommends.
+                    if ((onlySumup && !VCUtil.IsNumericColumn(sumupci)) || ((onlySumup && VCUtil.IsNumericColumn(sumupci) && (colFileSuffix != "")) || (modifiedSumupIndices.Length >= 2)))
                     {
-                        VCUtil.MakeInputXVDT(file, str21, inputVDTFile, inputXVDTFile, str35);
+                        VCUtil.MakeInputXVDT(input2VDTFile, inputX2VDTFile, inputVDTFile, inputXVDTFile, xRecommends);
                         inputVDTFile = inputXVDTFile;
-                        file = str21;
-                        int val3 = Func.GetMaxLength(str35);
-                        if (val3 == 0)
+                        input2VDTFile = inputX2VDTFile;
+                        int val = Func.GetMaxLength(xRecommends);
+                        if (val == 0)
                         {
-                            val3 = 1;
+                            val = 1;
                         }
-                        resulth["OutputXMaxLength"] = val3.ToString();
+                        resulth["OutputXMaxLength"] = val.ToString();
                     }
                 }
-                resulth["OutputXMatchCount"] = recommendIndex.ToString();
-                resulth["OutputYMatchCount"] = num28.ToString();
+                resulth["OutputXMatchCount"] = xMatchCount.ToString();
+                resulth["OutputYMatchCount"] = yMatchCount.ToString();
                 char ch = 'D';
-                bool flag9 = true;
+                bool reloaded = true;
                 if ((gi != 4) && (gi != 5))
                 {
-                    flag9 = this.ReadCSV(outputXCSVFile, crosstype, vMSCommandName, flag6, resulth, ga, paramht, info, sumNames, outSumNames, crossNames, outCrossNames, ga.dsuffix, ga.otherx, ga.othery);
+                    reloaded = this.ReadCSV(outputXCSVFile, crosstype, vMSCommandName, blabel, resulth, ga, paramht, sumupci, sumNames, outSumNames, crossNames, outCrossNames, ga.dsuffix, ga.otherx, ga.othery);
                 }
                 else if (gi == 4)
                 {
                     // Column type codes for the type file: 'D' keeps numbers, 'S' treats values as
                     // strings. Both sides of a mapped or combined column are strings.
-                    if (!VCUtil.IsNumericColumn(info2))
+                    if (!VCUtil.IsNumericColumn(crossci))
                     {
                         ch = 'S';
                     }
@@ -1598,13 +1591,13 @@ namespace VMSToolLib
                     }
                     if (otherx)
                     {
-                        str25 = info2.ColName;
+                        yColName = crossci.ColName;
                     }
-                    flag9 = this.ReloadCSV2(inputVDTFile, file, "", "D", ch.ToString(), str24, str25, resulth, ga.dsuffix);
+                    reloaded = this.ReloadCSV2(inputVDTFile, input2VDTFile, "", "D", ch.ToString(), xColName, yColName, resulth, ga.dsuffix);
                 }
                 else if (gi == 5)
                 {
-                    if (!VCUtil.IsNumericColumn(info) || (colFileSuffix != ""))
+                    if (!VCUtil.IsNumericColumn(sumupci) || (colFileSuffix != ""))
                     {
                         ch = 'S';
                     }
@@ -1612,13 +1605,13 @@ namespace VMSToolLib
                     {
                         ch = 'S';
                     }
-                    flag9 = this.ReloadCSV2(file, inputVDTFile, "", "D", ch.ToString(), "Index", str24, resulth, ga.dsuffix);
+                    reloaded = this.ReloadCSV2(input2VDTFile, inputVDTFile, "", "D", ch.ToString(), "Index", xColName, resulth, ga.dsuffix);
                 }
                 else
                 {
-                    flag9 = false;
+                    reloaded = false;
                 }
-                if (flag9)
+                if (reloaded)
                 {
                     string message = "グラフ用データを作成しました。";
                     // Bubble, scatter and index always warn that drawing may be slow. Other graphs
@@ -1627,7 +1620,7 @@ namespace VMSToolLib
                     {
                         message = message + "グラフ出力に時間がかかる場合があります。";
                     }
-                    else if (this.MayBeLateGraph(num22, num23, gi))
+                    else if (this.MayBeLateGraph(xTotal, yTotal, gi))
                     {
                         message = message + "グラフ出力に時間がかかる場合があります。";
                     }
@@ -1651,7 +1644,7 @@ namespace VMSToolLib
                 // and count > 7. Names of 5–8 characters give 1, and names longer than 8 give 3.
                 if ((gi != 4) && (gi != 5))
                 {
-                    for (int n = 0; n < num16; n++)
+                    for (int n = 0; n < rowCount; n++)
                     {
                         maxLength = Math.Max(maxLength, rows[n].Length);
                     }
@@ -1664,7 +1657,7 @@ namespace VMSToolLib
                 {
                     axisIndex = 1;
                 }
-                if ((maxLength > 2) && (num16 > 7))
+                if ((maxLength > 2) && (rowCount > 7))
                 {
                     axisIndex = 3;
                 }
@@ -1674,11 +1667,11 @@ namespace VMSToolLib
                 }
                 // An axis choice saved on the column overrides the automatic one. last_xaxis keeps
                 // that value, taken before the horizontal-bar and user overrides below.
-                if (info5.UsedXAxis != "")
+                if (xci.UsedXAxis != "")
                 {
                     try
                     {
-                        axisIndex = int.Parse(info5.UsedXAxis);
+                        axisIndex = int.Parse(xci.UsedXAxis);
                     }
                     catch (Exception)
                     {
@@ -1693,38 +1686,38 @@ namespace VMSToolLib
                         axisIndex = 0;
                     }
                 }
-                if ((((caller != "InputChanged") && !flag) || (caller == "sys_proc")) && (ga.xaxis >= 0))
+                if ((((caller != "InputChanged") && !inputChanged) || (caller == "sys_proc")) && (ga.xaxis >= 0))
                 {
                     axisIndex = ga.xaxis;
                 }
-                bool flag10 = false;
+                bool crossOptEnabled = false;
                 if (xrci >= 0)
                 {
-                    flag10 = true;
+                    crossOptEnabled = true;
                 }
                 if (gi == 5)
                 {
-                    flag10 = false;
+                    crossOptEnabled = false;
                 }
                 if (gi == 4)
                 {
-                    flag10 = false;
+                    crossOptEnabled = false;
                 }
                 if (gi == 3)
                 {
-                    flag10 = false;
+                    crossOptEnabled = false;
                 }
                 if (gi == 2)
                 {
-                    flag10 = false;
+                    crossOptEnabled = false;
                 }
                 if ((gi == 2) && (xrci >= 0))
                 {
-                    flag10 = true;
+                    crossOptEnabled = true;
                 }
                 if (gi == 0)
                 {
-                    this.SetToolBarButtonBoolProp("GoptToolBar", "[12]", "Enabled", flag10, false);
+                    this.SetToolBarButtonBoolProp("GoptToolBar", "[12]", "Enabled", crossOptEnabled, false);
                 }
                 else if (gi == 1)
                 {
@@ -1733,7 +1726,7 @@ namespace VMSToolLib
                 }
                 else if (gi == 2)
                 {
-                    this.SetToolBarButtonBoolProp("GoptToolBar", "[1]", "Enabled", flag10, false);
+                    this.SetToolBarButtonBoolProp("GoptToolBar", "[1]", "Enabled", crossOptEnabled, false);
                     this.SetToolBarButtonBoolProp("GoptToolBar", "[2]", "Enabled", false, false);
                 }
                 else
@@ -1765,11 +1758,11 @@ namespace VMSToolLib
                 {
                     resulth["OutputXAxis"] = "0";
                 }
-                this.last_xci = info5;
+                this.last_xci = xci;
                 this.lastMakeColumn = newca;
                 // ColumnInfo.csv is rewritten only when this call saved a sort or complete choice
                 // on a column.
-                if (flag3)
+                if (saveColumnInfo)
                 {
                     string columnInfoFile = Path.Combine(this.nodedir, "ColumnInfo.csv");
                     CSVParamFunc.WriteCSVFile(this.AnaDataColumns, columnInfoFile);
@@ -1781,18 +1774,18 @@ namespace VMSToolLib
                 // XYColumnh is appended, one row at a time, to CombiColumnInfo.csv, and
                 // making_graph is cleared. The whole table is appended on every call, so entries
                 // already in the file are appended again unless AppendCSVFile merges them.
-                string outputCSVFile = Path.Combine(this.nodedir, "CombiColumnInfo.csv");
+                string combiColumnInfoFile = Path.Combine(this.nodedir, "CombiColumnInfo.csv");
                 IDictionaryEnumerator enumerator = this.XYColumnh.GetEnumerator();
-                ColumnInfo info2 = null;
+                ColumnInfo combici = null;
                 ColumnInfo[] infoArray = new ColumnInfo[1];
                 // Each entry is wrapped in a one-element array because AppendCSVFile takes an
                 // array of parameter rows.
                 while (enumerator.MoveNext())
                 {
                     string key = (string)enumerator.Key;
-                    info2 = (ColumnInfo)enumerator.Value;
-                    infoArray[0] = info2;
-                    CSVParamFunc.AppendCSVFile(infoArray, outputCSVFile);
+                    combici = (ColumnInfo)enumerator.Value;
+                    infoArray[0] = combici;
+                    CSVParamFunc.AppendCSVFile(infoArray, combiColumnInfoFile);
                 }
                 this.making_graph = false;
             }
