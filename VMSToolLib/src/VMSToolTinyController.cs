@@ -1923,38 +1923,36 @@ namespace VMSToolLib
             SortAttrInfo[] prjsortattrs = null;
             SortAttrInfo[] usersortattrs = null;
             SortAttrInfo[] siarys = null;
-            SortAttrInfo[] infoArray5 = null;
             SortAttrInfo info = new SortAttrInfo();
             siary = (SortAttrInfo[])loader.LoadCSVParams(this.sys.VMSToolLib + @"\SortAttr.csv", "VMSToolLib.Param.SortAttrInfo");
             if (siary == null)
             {
                 return false;
             }
-            string path = this.sys.VMSToolWorkDirectory + @"\UserSortAttr1.csv";
-            FileInfo info2 = new FileInfo(path);
-            if (info2.Exists)
+            string userSortAttrFile = this.sys.VMSToolWorkDirectory + @"\UserSortAttr1.csv";
+            FileInfo userSortAttrInfo = new FileInfo(userSortAttrFile);
+            if (userSortAttrInfo.Exists)
             {
-                prjsortattrs = (SortAttrInfo[])loader.LoadCSVParams(path, "VMSToolLib.Param.SortAttrInfo");
-            }
-            if (prjsortattrs == null)
-            {
-                prjsortattrs = new SortAttrInfo[0];
-            }
-            string str2 = this.prjdir + @"\UserSortAttr2.csv";
-            FileInfo info3 = new FileInfo(str2);
-            if (info3.Exists)
-            {
-                usersortattrs = (SortAttrInfo[])loader.LoadCSVParams(str2, "VMSToolLib.Param.SortAttrInfo");
+                usersortattrs = (SortAttrInfo[])loader.LoadCSVParams(userSortAttrFile, "VMSToolLib.Param.SortAttrInfo");
             }
             if (usersortattrs == null)
             {
                 usersortattrs = new SortAttrInfo[0];
             }
-            siarys = (SortAttrInfo[])CSVParamFunc.ParamMerge(prjsortattrs, usersortattrs, "SortName");
+            string prjSortAttrFile = this.prjdir + @"\UserSortAttr2.csv";
+            FileInfo prjSortAttrInfo = new FileInfo(prjSortAttrFile);
+            if (prjSortAttrInfo.Exists)
+            {
+                prjsortattrs = (SortAttrInfo[])loader.LoadCSVParams(prjSortAttrFile, "VMSToolLib.Param.SortAttrInfo");
+            }
+            if (prjsortattrs == null)
+            {
+                prjsortattrs = new SortAttrInfo[0];
+            }
+            siarys = (SortAttrInfo[])CSVParamFunc.ParamMerge(usersortattrs, prjsortattrs, "SortName");
             Array.Sort(siarys, info);
             Array.Reverse(siarys);
-            infoArray5 = (SortAttrInfo[])CSVParamFunc.ParamAdd(siarys, siary);
-            this.SysSortAttr = infoArray5;
+            this.SysSortAttr = (SortAttrInfo[])CSVParamFunc.ParamAdd(siarys, siary);
             return true;
         }
 
@@ -1965,42 +1963,40 @@ namespace VMSToolLib
         public bool SetupSysSortAttrInt()
         {
             ParamLoader loader = new ParamLoader();
-            SortAttrIntInfo[] infoArray = null;
+            SortAttrIntInfo[] siary = null;
             SortAttrIntInfo[] prjsortattrs = null;
             SortAttrIntInfo[] usersortattrs = null;
-            SortAttrIntInfo[] infoArray4 = null;
-            SortAttrIntInfo[] infoArray5 = null;
+            SortAttrIntInfo[] siarys = null;
             SortAttrIntInfo info = new SortAttrIntInfo();
-            infoArray = (SortAttrIntInfo[])loader.LoadCSVParams(this.sys.VMSToolLib + @"\SortInt.csv", "VMSToolLib.Param.SortAttrIntInfo");
-            if (infoArray == null)
+            siary = (SortAttrIntInfo[])loader.LoadCSVParams(this.sys.VMSToolLib + @"\SortInt.csv", "VMSToolLib.Param.SortAttrIntInfo");
+            if (siary == null)
             {
                 return false;
             }
-            string path = this.sys.VMSToolWorkDirectory + @"\UserSortAttrInt1.csv";
-            FileInfo info2 = new FileInfo(path);
-            if (info2.Exists)
+            string userSortAttrFile = this.sys.VMSToolWorkDirectory + @"\UserSortAttrInt1.csv";
+            FileInfo userSortAttrInfo = new FileInfo(userSortAttrFile);
+            if (userSortAttrInfo.Exists)
             {
-                prjsortattrs = (SortAttrIntInfo[])loader.LoadCSVParams(path, "VMSToolLib.Param.SortAttrIntInfo");
-            }
-            if (prjsortattrs == null)
-            {
-                prjsortattrs = new SortAttrIntInfo[0];
-            }
-            string str2 = this.prjdir + @"\UserSortAttrInt2.csv";
-            FileInfo info3 = new FileInfo(str2);
-            if (info3.Exists)
-            {
-                usersortattrs = (SortAttrIntInfo[])loader.LoadCSVParams(str2, "VMSToolLib.Param.SortAttrIntInfo");
+                usersortattrs = (SortAttrIntInfo[])loader.LoadCSVParams(userSortAttrFile, "VMSToolLib.Param.SortAttrIntInfo");
             }
             if (usersortattrs == null)
             {
                 usersortattrs = new SortAttrIntInfo[0];
             }
-            infoArray4 = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(prjsortattrs, usersortattrs);
-            Array.Sort(infoArray4, info);
-            Array.Reverse(infoArray4);
-            infoArray5 = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(infoArray4, infoArray);
-            this.SysSortAttrInt = infoArray5;
+            string prjSortAttrFile = this.prjdir + @"\UserSortAttrInt2.csv";
+            FileInfo prjSortAttrInfo = new FileInfo(prjSortAttrFile);
+            if (prjSortAttrInfo.Exists)
+            {
+                prjsortattrs = (SortAttrIntInfo[])loader.LoadCSVParams(prjSortAttrFile, "VMSToolLib.Param.SortAttrIntInfo");
+            }
+            if (prjsortattrs == null)
+            {
+                prjsortattrs = new SortAttrIntInfo[0];
+            }
+            siarys = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(usersortattrs, prjsortattrs);
+            Array.Sort(siarys, info);
+            Array.Reverse(siarys);
+            this.SysSortAttrInt = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(siarys, siary);
             return true;
         }
 
