@@ -2514,27 +2514,27 @@ namespace VMSToolLib
                 copyhists[i - 1] = csis[i].Hist;
             }
             Hashtable ht = VCUtil.SetSumupParam(index, copycolis, hist, copyhists, this.AnaDataColumns, "");
-            string str3 = (string)ht["FNBody"];
-            string path = "Sumup1-" + str3 + ".csv";
-            string str5 = Path.Combine(this.nodedir, "Sumup1");
-            string outputCSVFile = Path.Combine(str5, path);
+            string fNBody = (string)ht["FNBody"];
+            string outputCSVName = "Sumup1-" + fNBody + ".csv";
+            string outputCSVDir = Path.Combine(this.nodedir, "Sumup1");
+            string outputCSVFile = Path.Combine(outputCSVDir, outputCSVName);
             FileInfo info = new FileInfo(outputCSVFile);
             string vMSCommandName = "Sumup1";
             bool flag = false;
-            int num3 = 0;
+            int ret = 0;
             if (!info.Exists)
             {
                 flag = true;
             }
             if (flag)
             {
-                num3 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, ht);
+                ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, ht);
             }
             else
             {
                 return outputCSVFile;
             }
-            if (num3 != 0)
+            if (ret != 0)
             {
                 this.statcheck.SendStatus("集計に失敗しました。");
                 return null;
@@ -2559,7 +2559,7 @@ namespace VMSToolLib
             ControllerSortInfo info = new ControllerSortInfo();
             int index = 0;
             int length = colis.Length;
-            int num3 = 0;
+            int completeNum = 0;
             int sortindex = -1;
             string src = "";
             AttrSorter sorter = new AttrSorter();
@@ -2575,23 +2575,23 @@ namespace VMSToolLib
             Array.Reverse(ary);
             if (orecommend >= 0)
             {
-                num3 = orecommend;
+                completeNum = orecommend;
             }
             // Each combined key is joined with ',' by MakeCrossLine and then changed to '-', so
             // that ',' can separate the keys. For example "A,1" becomes "A-1".
             ArrayList list = Func.MakeCrossLine(Func.ToArrayList(ary), null, start0);
-            string[] strArray2 = (string[])list.ToArray(typeof(string));
-            int num4 = strArray2.Length;
-            for (index = 0; index < num4; index++)
+            string[] crossKeys = (string[])list.ToArray(typeof(string));
+            int keyCount = crossKeys.Length;
+            for (index = 0; index < keyCount; index++)
             {
-                strArray2[index] = strArray2[index].Replace(',', '-');
+                crossKeys[index] = crossKeys[index].Replace(',', '-');
             }
-            src = string.Join(",", strArray2);
+            src = string.Join(",", crossKeys);
             string[] sa = null;
             char[] separator = new char[] { ',' };
             sa = src.Split(separator);
-            // num3 is 0 or more on this line, so sortindex starts at 0 and only osi can change it.
-            if (num3 >= 0)
+            // completeNum is 0 or more on this line, so sortindex starts at 0 and only osi can change it.
+            if (completeNum >= 0)
             {
                 sortindex = 0;
             }
@@ -2614,14 +2614,13 @@ namespace VMSToolLib
                 Array.Reverse(sa);
                 src = string.Join(",", sa);
             }
-            string sumupCSV = null;
-            sumupCSV = this.GetSumupCSV(colis, csis);
+            string sumupCSV = this.GetSumupCSV(colis, csis);
             if ((sortindex == 4) || (sortindex == 5))
             {
                 if (sumupCSV != null)
                 {
                     sa = sorter.SortByCount(sumupCSV, true, sortindex == 4);
-                    if ((sa != null) && (num3 >= 0))
+                    if ((sa != null) && (completeNum >= 0))
                     {
                         src = VCUtil.MergeRecommends(src, sa, sortindex == 4);
                     }
@@ -2632,7 +2631,7 @@ namespace VMSToolLib
                 }
             }
             string pat = "";
-            string[] strArray5 = null;
+            string[] sonotaNames = null;
             if (this.m_ga.sonota != "")
             {
                 pat = this.m_ga.sonota;
@@ -2642,15 +2641,15 @@ namespace VMSToolLib
                 }
                 if (pat != "")
                 {
-                    strArray5 = pat.Split(new char[] { ',' });
-                    sa = sorter.SortSonotaN(colis.Length, src.Split(new char[] { ',' }), strArray5);
+                    sonotaNames = pat.Split(new char[] { ',' });
+                    sa = sorter.SortSonotaN(colis.Length, src.Split(new char[] { ',' }), sonotaNames);
                     src = string.Join(",", sa);
                 }
             }
             if (sumupCSV != null)
             {
                 sa = sorter.SortByCount(sumupCSV, true, true);
-                sa = sorter.SortSonotaN(colis.Length, sa, strArray5);
+                sa = sorter.SortSonotaN(colis.Length, sa, sonotaNames);
                 if (sa != null)
                 {
                     info.MuchOrderRecommends = VCUtil.MergeRecommends(src, sa, true);
@@ -2662,7 +2661,7 @@ namespace VMSToolLib
             }
             info.Recommends = src;
             info.Hist = "";
-            info.Recommend = num3;
+            info.Recommend = completeNum;
             info.SortIndex = sortindex;
             info.RecommendCount = info.Recommends.Split(new char[] { ',' }).Length;
             // flag is always true here, so the combined column is marked and appended on every
@@ -2708,7 +2707,7 @@ namespace VMSToolLib
             string minValue = info.MinValue;
             PrettyJudge judge = new PrettyJudge();
             bool flag = false;
-            string str5 = "";
+            string colFileSuffix = "";
             // Range-type columns use their ".hist" files unless unhist is set. The values then
             // count as string bins, and the bin order comes from PrettyInfo.csv, not from a sort
             // rule.
@@ -2717,53 +2716,52 @@ namespace VMSToolLib
                 flag = true;
                 if (!unhist)
                 {
-                    str5 = ".hist";
+                    colFileSuffix = ".hist";
                     vMSUtilType = "String";
                 }
             }
             string colName = info.ColName;
-            string str7 = "Col1={\"" + colName + "\"},Col1Hist={\"" + str5 + "\"}";
-            string inputCSVDir = Path.Combine(this.nodedir, "VMSSplit");
-            string path = "input-" + info.ColFileName + str5 + ".vdt";
-            string inputCSVFile = Path.Combine(inputCSVDir, path);
-            string outDir = "Sumup1-" + info.ColFileName + str5 + ".csv";
-            string str12 = Path.Combine(this.nodedir, "Sumup1");
-            string outputCSVFile = Path.Combine(str12, outDir);
-            FileInfo info2 = new FileInfo(inputCSVFile);
-            FileInfo info3 = new FileInfo(outputCSVFile);
-            string[] r2 = null;
-            ControllerSortInfo info4 = new ControllerSortInfo();
-            if (!info2.Exists)
+            string cmdline = "Col1={\"" + colName + "\"},Col1Hist={\"" + colFileSuffix + "\"}";
+            string inputVDTDir = Path.Combine(this.nodedir, "VMSSplit");
+            string inputVDTName = "input-" + info.ColFileName + colFileSuffix + ".vdt";
+            string inputVDTFile = Path.Combine(inputVDTDir, inputVDTName);
+            string outputCSVName = "Sumup1-" + info.ColFileName + colFileSuffix + ".csv";
+            string outputCSVDir = Path.Combine(this.nodedir, "Sumup1");
+            string outputCSVFile = Path.Combine(outputCSVDir, outputCSVName);
+            FileInfo inputVDTInfo = new FileInfo(inputVDTFile);
+            FileInfo outputCSVInfo = new FileInfo(outputCSVFile);
+            string[] sa = null;
+            ControllerSortInfo csi = new ControllerSortInfo();
+            if (!inputVDTInfo.Exists)
             {
                 return null;
             }
-            bool flag2 = false;
-            if (!info3.Exists)
+            bool needSumup = false;
+            if (!outputCSVInfo.Exists)
             {
-                flag2 = true;
+                needSumup = true;
             }
-            else if (info2.LastWriteTime >= info3.LastWriteTime)
+            else if (inputVDTInfo.LastWriteTime >= outputCSVInfo.LastWriteTime)
             {
-                flag2 = true;
+                needSumup = true;
             }
             string vMSCommandName = "Sumup1";
-            int num3 = 0;
-            if (flag2)
+            int ret = 0;
+            if (needSumup)
             {
-                num3 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, str7);
-                if (num3 != 0)
+                ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, vMSCommandName, cmdline);
+                if (ret != 0)
                 {
                     this.statcheck.SendStatus("集計に失敗しました。");
                     return null;
                 }
             }
-            info3 = new FileInfo(outputCSVFile);
-            if (!info3.Exists)
+            outputCSVInfo = new FileInfo(outputCSVFile);
+            if (!outputCSVInfo.Exists)
             {
                 return null;
             }
             string[] dst = Func.PickupCSVColumn(outputCSVFile, 0);
-            string[] array = null;
             NumericComparer comparer = new NumericComparer();
             // The VMSType codes "int" and "dbl" sort by number (e.g. 2 before 10). Everything else
             // sorts as plain strings.
@@ -2775,11 +2773,10 @@ namespace VMSToolLib
             {
                 Array.Sort(dst);
             }
-            array = dst;
             AttrSorter sorter = new AttrSorter();
-            string useList = string.Join(",", array);
+            string useList = string.Join(",", dst);
             int completeNum = -1;
-            AttrSorter.AttrSortResult result2 = null;
+            AttrSorter.AttrSortResult sortResult = null;
             if (info.UsedComplete != "")
             {
                 try
@@ -2795,18 +2792,18 @@ namespace VMSToolLib
                 completeNum = orecommend;
             }
             // Only plain string columns with user sorting enabled use the string rule table.
-            // Numeric-string and attribute types use the integer table. For the others, result2
+            // Numeric-string and attribute types use the integer table. For the others, sortResult
             // stays null.
-            if (((vMSUtilType == "String") && (str5 == "")) && !flag)
+            if (((vMSUtilType == "String") && (colFileSuffix == "")) && !flag)
             {
                 if ((this.SortResults[coli] == null) && (info.UserSortEnable == "1"))
                 {
                     this.SortResults[coli] = sorter.RecommendInfo(useList, this.SysSortAttr, info.SortName);
                 }
-                result2 = this.SortResults[coli];
-                if (((result2 != null) && result2.Found) && (completeNum == -1))
+                sortResult = this.SortResults[coli];
+                if (((sortResult != null) && sortResult.Found) && (completeNum == -1))
                 {
-                    completeNum = result2.RecommendCompleteType;
+                    completeNum = sortResult.RecommendCompleteType;
                 }
             }
             else if (",IntStrNA,Attr,AttrNA,".IndexOf("," + vMSUtilType + ",") >= 0)
@@ -2815,23 +2812,23 @@ namespace VMSToolLib
                 {
                     this.SortResults[coli] = sorter.RecommendInfo(useList, this.SysSortAttrInt, info.SortName);
                 }
-                result2 = this.SortResults[coli];
-                if (((result2 != null) && result2.Found) && (completeNum == -1))
+                sortResult = this.SortResults[coli];
+                if (((sortResult != null) && sortResult.Found) && (completeNum == -1))
                 {
-                    completeNum = result2.RecommendCompleteType;
+                    completeNum = sortResult.RecommendCompleteType;
                 }
             }
-            this.SaveSortAttrSearchTime(result2);
+            this.SaveSortAttrSearchTime(sortResult);
             string src = useList;
-            string str14 = Path.Combine(this.nodedir, "PrettyInfo.csv");
-            if (str5 != "")
+            string prettyInfoFile = Path.Combine(this.nodedir, "PrettyInfo.csv");
+            if (colFileSuffix != "")
             {
                 if (flag)
                 {
-                    string[] strArray3 = VCUtil.GetPrettyRange(colName, str14);
-                    if (strArray3 != null)
+                    string[] prettyRange = VCUtil.GetPrettyRange(colName, prettyInfoFile);
+                    if (prettyRange != null)
                     {
-                        src = string.Join(",", strArray3);
+                        src = string.Join(",", prettyRange);
                     }
                 }
             }
@@ -2850,7 +2847,7 @@ namespace VMSToolLib
             // otherwise string order (2). osi from the caller overrides both.
             if (sortindex < 0)
             {
-                if ((completeNum >= 0) && ((result2 != null) && result2.Found))
+                if ((completeNum >= 0) && ((sortResult != null) && sortResult.Found))
                 {
                     sortindex = 0;
                 }
@@ -2867,53 +2864,53 @@ namespace VMSToolLib
             // type. completeNum must be a valid index into it.
             if ((sortindex == 0) || (sortindex == 1))
             {
-                if ((completeNum >= 0) && ((result2 != null) && result2.Found))
+                if ((completeNum >= 0) && ((sortResult != null) && sortResult.Found))
                 {
-                    src = result2.CompletedAttrs[completeNum];
+                    src = sortResult.CompletedAttrs[completeNum];
                 }
             }
             if ((sortindex == 2) || (sortindex == 3))
             {
-                if ((completeNum >= 0) && ((result2 != null) && result2.Found))
+                if ((completeNum >= 0) && ((sortResult != null) && sortResult.Found))
                 {
-                    src = result2.CompletedAttrs[completeNum];
+                    src = sortResult.CompletedAttrs[completeNum];
                 }
                 // Histogram bins keep their PrettyInfo order. Sorting them as strings would put
                 // "10-20" before "2-4".
                 if (!flag)
                 {
-                    r2 = src.Split(new char[] { ',' });
+                    sa = src.Split(new char[] { ',' });
                     if ((c == "int") || (c == "dbl"))
                     {
-                        Array.Sort(r2, comparer);
+                        Array.Sort(sa, comparer);
                     }
                     else
                     {
-                        Array.Sort(r2);
+                        Array.Sort(sa);
                     }
-                    src = string.Join(",", r2);
+                    src = string.Join(",", sa);
                 }
             }
             if ((sortindex == 1) || (sortindex == 3))
             {
-                r2 = src.Split(new char[] { ',' });
-                Array.Reverse(r2);
-                src = string.Join(",", r2);
+                sa = src.Split(new char[] { ',' });
+                Array.Reverse(sa);
+                src = string.Join(",", sa);
             }
             if ((sortindex == 4) || (sortindex == 5))
             {
-                if ((completeNum >= 0) && ((result2 != null) && result2.Found))
+                if ((completeNum >= 0) && ((sortResult != null) && sortResult.Found))
                 {
-                    src = result2.CompletedAttrs[completeNum];
+                    src = sortResult.CompletedAttrs[completeNum];
                 }
-                r2 = sorter.SortByCount(outputCSVFile, true, sortindex == 4);
-                if (r2 != null)
+                sa = sorter.SortByCount(outputCSVFile, true, sortindex == 4);
+                if (sa != null)
                 {
-                    src = VCUtil.MergeRecommends(src, r2, sortindex == 4);
+                    src = VCUtil.MergeRecommends(src, sa, sortindex == 4);
                 }
             }
             string pat = "";
-            string[] strArray6 = null;
+            string[] sonotaNames = null;
             if (this.m_ga.sonota != "")
             {
                 pat = this.m_ga.sonota;
@@ -2923,43 +2920,43 @@ namespace VMSToolLib
                 }
                 if (pat != "")
                 {
-                    strArray6 = pat.Split(new char[] { ',' });
-                    r2 = sorter.SortSonotaN(1, src.Split(new char[] { ',' }), strArray6);
-                    src = string.Join(",", r2);
+                    sonotaNames = pat.Split(new char[] { ',' });
+                    sa = sorter.SortSonotaN(1, src.Split(new char[] { ',' }), sonotaNames);
+                    src = string.Join(",", sa);
                 }
             }
             // MuchOrderRecommends is always count-ordered (most first) and merged with the shown
             // order. TopN uses it so that "Top N" means the N most frequent values.
-            r2 = sorter.SortByCount(outputCSVFile, true, true);
-            r2 = sorter.SortSonotaN(1, r2, strArray6);
-            if (r2 != null)
+            sa = sorter.SortByCount(outputCSVFile, true, true);
+            sa = sorter.SortSonotaN(1, sa, sonotaNames);
+            if (sa != null)
             {
-                info4.MuchOrderRecommends = VCUtil.MergeRecommends(src, r2, true);
+                csi.MuchOrderRecommends = VCUtil.MergeRecommends(src, sa, true);
             }
-            info4.Recommends = src;
-            info4.Asr = result2;
-            info4.Hist = str5;
-            info4.Recommend = completeNum;
-            info4.SortIndex = sortindex;
-            info4.RecommendCount = info4.Recommends.Split(new char[] { ',' }).Length;
+            csi.Recommends = src;
+            csi.Asr = sortResult;
+            csi.Hist = colFileSuffix;
+            csi.Recommend = completeNum;
+            csi.SortIndex = sortindex;
+            csi.RecommendCount = csi.Recommends.Split(new char[] { ',' }).Length;
             // ColumnInfo.csv is rewritten whenever a new tally was run or the column was first
             // marked as tallied.
-            bool flag4 = flag2;
+            bool saveColumnInfo = needSumup;
             if (info.Sumup1 != "1")
             {
-                flag4 = true;
+                saveColumnInfo = true;
             }
-            if (flag4)
+            if (saveColumnInfo)
             {
                 info.Sumup1 = "1";
-                if ((info4.Asr != null) && (info4.Asr.SAInfo != null))
+                if ((csi.Asr != null) && (csi.Asr.SAInfo != null))
                 {
-                    info.Sumup1Sort = info4.Asr.SAInfo.DefType;
+                    info.Sumup1Sort = csi.Asr.SAInfo.DefType;
                 }
-                string str16 = Path.Combine(this.nodedir, "ColumnInfo.csv");
-                CSVParamFunc.WriteCSVFile(this.AnaDataColumns, str16);
+                string columnInfoFile = Path.Combine(this.nodedir, "ColumnInfo.csv");
+                CSVParamFunc.WriteCSVFile(this.AnaDataColumns, columnInfoFile);
             }
-            return info4;
+            return csi;
         }
 
         /// <summary>
@@ -2980,26 +2977,26 @@ namespace VMSToolLib
             {
                 sy = "";
             }
-            string[] strArray = sx.Split(new char[] { ',' });
-            string[] strArray2 = sy.Split(new char[] { ',' });
+            string[] sumupColNames = sx.Split(new char[] { ',' });
+            string[] crossColNames = sy.Split(new char[] { ',' });
             int index = 0;
             int length = 0;
-            int num3 = -1;
-            ArrayList list = new ArrayList();
-            ArrayList list2 = new ArrayList();
-            Hashtable hashtable = new Hashtable();
+            int coli = -1;
+            ArrayList sumupList = new ArrayList();
+            ArrayList crossList = new ArrayList();
+            Hashtable pickupSet = new Hashtable();
             string coln = "";
-            length = strArray.Length;
+            length = sumupColNames.Length;
             for (index = 0; index < length; index++)
             {
-                coln = strArray[index];
+                coln = sumupColNames[index];
                 if (coln != "")
                 {
-                    num3 = this.ColumnName2Index(coln);
-                    if (num3 != -1)
+                    coli = this.ColumnName2Index(coln);
+                    if (coli != -1)
                     {
-                        hashtable[num3] = num3;
-                        list.Add(num3);
+                        pickupSet[coli] = coli;
+                        sumupList.Add(coli);
                     }
                     else
                     {
@@ -3007,17 +3004,17 @@ namespace VMSToolLib
                     }
                 }
             }
-            length = strArray2.Length;
+            length = crossColNames.Length;
             for (index = 0; index < length; index++)
             {
-                coln = strArray2[index];
+                coln = crossColNames[index];
                 if (coln != "")
                 {
-                    num3 = this.ColumnName2Index(coln);
-                    if (num3 != -1)
+                    coli = this.ColumnName2Index(coln);
+                    if (coli != -1)
                     {
-                        hashtable[num3] = num3;
-                        list2.Add(num3);
+                        pickupSet[coli] = coli;
+                        crossList.Add(coli);
                     }
                     else
                     {
@@ -3025,43 +3022,43 @@ namespace VMSToolLib
                     }
                 }
             }
-            int[] numArray = (int[])list.ToArray(typeof(int));
-            int[] numArray2 = (int[])list2.ToArray(typeof(int));
-            length = numArray.Length;
+            int[] sumupIndices = (int[])sumupList.ToArray(typeof(int));
+            int[] crossIndices = (int[])crossList.ToArray(typeof(int));
+            length = sumupIndices.Length;
             if (length < 1)
             {
                 return 1;
             }
-            newca.ModifiedSumupSelectedIndex = numArray[length - 1];
+            newca.ModifiedSumupSelectedIndex = sumupIndices[length - 1];
             if (length > 1)
             {
-                int[] destinationArray = new int[numArray.Length - 1];
-                Array.Copy(numArray, destinationArray, numArray.Length - 1);
-                newca.ModifiedSumupFixIndices = destinationArray;
+                int[] sumupFixIndices = new int[sumupIndices.Length - 1];
+                Array.Copy(sumupIndices, sumupFixIndices, sumupIndices.Length - 1);
+                newca.ModifiedSumupFixIndices = sumupFixIndices;
                 Array.Reverse(newca.ModifiedSumupFixIndices);
             }
-            newca.ModifiedSumupIndices = numArray;
+            newca.ModifiedSumupIndices = sumupIndices;
             Array.Reverse(newca.ModifiedSumupIndices);
-            length = numArray2.Length;
+            length = crossIndices.Length;
             if (length > 0)
             {
-                newca.ModifiedCrossSelectedIndex = numArray2[length - 1];
+                newca.ModifiedCrossSelectedIndex = crossIndices[length - 1];
                 if (length > 1)
                 {
                     // The cross fix list is not reversed, unlike the sumup fix list. For Y "P,Q,R"
                     // with indices 1,2,4, fix stays {1,2} while the cross list becomes {4,2,1}.
-                    int[] numArray6 = new int[numArray2.Length - 1];
-                    Array.Copy(numArray2, numArray6, numArray2.Length - 1);
-                    newca.ModifiedCrossFixIndices = numArray6;
+                    int[] crossFixIndices = new int[crossIndices.Length - 1];
+                    Array.Copy(crossIndices, crossFixIndices, crossIndices.Length - 1);
+                    newca.ModifiedCrossFixIndices = crossFixIndices;
                 }
-                newca.ModifiedCrossIndices = numArray2;
+                newca.ModifiedCrossIndices = crossIndices;
                 Array.Reverse(newca.ModifiedCrossIndices);
             }
-            ICollection keys = hashtable.Keys;
-            int[] array = new int[keys.Count];
-            keys.CopyTo(array, 0);
-            Array.Sort<int>(array);
-            newca.PickupIndices = array;
+            ICollection keys = pickupSet.Keys;
+            int[] pickupIndices = new int[keys.Count];
+            keys.CopyTo(pickupIndices, 0);
+            Array.Sort<int>(pickupIndices);
+            newca.PickupIndices = pickupIndices;
             return 0;
         }
 
