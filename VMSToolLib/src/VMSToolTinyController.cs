@@ -3069,29 +3069,29 @@ namespace VMSToolLib
         /// </summary>
         public bool MakeCombinationInput(int sumi, int[] scheck, string shist, string[] schist, ColumnInfo[] ci, string fname)
         {
-            string str = "";
-            string str2 = "";
+            string colName = "";
+            string colFileName = "";
             int index = 0;
-            int num2 = 0;
+            int length = 0;
             ArrayList list = new ArrayList();
-            string path = Path.Combine(this.nodedir, "VMSSplit");
-            string str4 = "";
-            string str5 = "";
+            string inputCSVDir = Path.Combine(this.nodedir, "VMSSplit");
+            string inputCSVFile = "";
+            string inputCSVName = "";
             string[] lines = null;
-            string[] fieldArys2 = null;
-            str = ci[sumi].ColName + shist;
-            str2 = ci[sumi].ColFileName + shist;
-            list.Add(str);
-            str5 = "input-" + str2 + ".csv";
-            str4 = Path.Combine(path, str5);
-            FileInfo info = new FileInfo(str4);
-            FileInfo info2 = new FileInfo(fname);
+            string[] combined = null;
+            colName = ci[sumi].ColName + shist;
+            colFileName = ci[sumi].ColFileName + shist;
+            list.Add(colName);
+            inputCSVName = "input-" + colFileName + ".csv";
+            inputCSVFile = Path.Combine(inputCSVDir, inputCSVName);
+            FileInfo inputCSVInfo = new FileInfo(inputCSVFile);
+            FileInfo fnameInfo = new FileInfo(fname);
             bool flag = false;
-            if (!info2.Exists)
+            if (!fnameInfo.Exists)
             {
                 flag = true;
             }
-            else if (info.LastWriteTime >= info2.LastWriteTime)
+            else if (inputCSVInfo.LastWriteTime >= fnameInfo.LastWriteTime)
             {
                 flag = true;
             }
@@ -3099,31 +3099,31 @@ namespace VMSToolLib
             {
                 return true;
             }
-            fieldArys2 = Func.File2Line(str4);
-            if (fieldArys2 == null)
+            combined = Func.File2Line(inputCSVFile);
+            if (combined == null)
             {
                 return false;
             }
-            num2 = scheck.Length;
-            for (index = 0; index < num2; index++)
+            length = scheck.Length;
+            for (index = 0; index < length; index++)
             {
-                str = ci[scheck[index]].ColName + schist[index];
-                str2 = ci[scheck[index]].ColFileName + schist[index];
-                list.Add(str);
-                str5 = "input-" + str2 + ".csv";
-                str4 = Path.Combine(path, str5);
-                lines = Func.File2Line(str4);
+                colName = ci[scheck[index]].ColName + schist[index];
+                colFileName = ci[scheck[index]].ColFileName + schist[index];
+                list.Add(colName);
+                inputCSVName = "input-" + colFileName + ".csv";
+                inputCSVFile = Path.Combine(inputCSVDir, inputCSVName);
+                lines = Func.File2Line(inputCSVFile);
                 if (lines == null)
                 {
                     return false;
                 }
-                fieldArys2 = Func.StringArrayJoin(lines, fieldArys2, "-");
-                if (fieldArys2 == null)
+                combined = Func.StringArrayJoin(lines, combined, "-");
+                if (combined == null)
                 {
                     return false;
                 }
             }
-            return Func.Line2File(fieldArys2, fname);
+            return Func.Line2File(combined, fname);
         }
 
         /// <summary>
@@ -3134,16 +3134,15 @@ namespace VMSToolLib
         public bool MakeCombinationInput(int[] colis, string[] colhists, ColumnInfo[] ci, string fname)
         {
             int index = colis[0];
-            int index2 = 0;
-            int length = 0;
+            int i = 0;
             string str = colhists[0];
-            length = colis.Length;
+            int length = colis.Length;
             int[] sCheck = new int[length - 1];
             string[] sCHist = new string[length - 1];
-            for (index2 = 0; index2 < (length - 1); index2++)
+            for (i = 0; i < (length - 1); i++)
             {
-                sCheck[index2] = colis[index2 + 1];
-                sCHist[index2] = colhists[index2 + 1];
+                sCheck[i] = colis[i + 1];
+                sCHist[i] = colhists[i + 1];
             }
             return this.MakeCombinationInput(index, sCheck, str, sCHist, ci, fname);
         }
@@ -3155,25 +3154,25 @@ namespace VMSToolLib
         /// </summary>
         public bool MakeCombinationInputVDT(int sumi, int[] scheck, string shist, string[] schist, ColumnInfo[] ci, string fname)
         {
-            string str = "";
-            string str2 = "";
+            string colName = "";
+            string colFileName = "";
             ArrayList list = new ArrayList();
-            string path = Path.Combine(this.nodedir, "VMSSplit");
-            string str4 = "";
-            string str5 = "";
-            str = ci[sumi].ColName + shist;
-            str2 = ci[sumi].ColFileName + shist;
-            list.Add(str);
-            str5 = "input-" + str2 + ".vdt";
-            str4 = Path.Combine(path, str5);
-            FileInfo info = new FileInfo(str4);
-            FileInfo info2 = new FileInfo(fname);
+            string inputVDTDir = Path.Combine(this.nodedir, "VMSSplit");
+            string inputVDTFile = "";
+            string inputVDTName = "";
+            colName = ci[sumi].ColName + shist;
+            colFileName = ci[sumi].ColFileName + shist;
+            list.Add(colName);
+            inputVDTName = "input-" + colFileName + ".vdt";
+            inputVDTFile = Path.Combine(inputVDTDir, inputVDTName);
+            FileInfo inputVDTInfo = new FileInfo(inputVDTFile);
+            FileInfo fnameInfo = new FileInfo(fname);
             bool flag = false;
-            if (!info2.Exists)
+            if (!fnameInfo.Exists)
             {
                 flag = true;
             }
-            else if (info.LastWriteTime >= info2.LastWriteTime)
+            else if (inputVDTInfo.LastWriteTime >= fnameInfo.LastWriteTime)
             {
                 flag = true;
             }
@@ -3181,27 +3180,24 @@ namespace VMSToolLib
             {
                 return true;
             }
-            Hashtable htCmdline = null;
-            htCmdline = VCUtil.SetSumupParam(sumi, scheck, shist, schist, ci, "");
+            Hashtable htCmdline = VCUtil.SetSumupParam(sumi, scheck, shist, schist, ci, "");
             string function = "Combi1";
-            int num3 = 0;
-            num3 = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, function, htCmdline);
-            return (num3 == 0);
+            int ret = VMSToolAPIX.CallVMS(this.sys, this.prjdir, this.node, function, htCmdline);
+            return (ret == 0);
         }
 
         public bool MakeCombinationInputVDT(int[] colis, string[] colhists, ColumnInfo[] ci, string fname)
         {
             int index = colis[0];
-            int index2 = 0;
-            int length = 0;
+            int i = 0;
             string str = colhists[0];
-            length = colis.Length;
+            int length = colis.Length;
             int[] sCheck = new int[length - 1];
             string[] sCHist = new string[length - 1];
-            for (index2 = 0; index2 < (length - 1); index2++)
+            for (i = 0; i < (length - 1); i++)
             {
-                sCheck[index2] = colis[index2 + 1];
-                sCHist[index2] = colhists[index2 + 1];
+                sCheck[i] = colis[i + 1];
+                sCHist[i] = colhists[i + 1];
             }
             return this.MakeCombinationInputVDT(index, sCheck, str, sCHist, ci, fname);
         }
@@ -3230,10 +3226,9 @@ namespace VMSToolLib
         /// </summary>
         public bool GetRowColumn(string csvfile, string rccsvfile)
         {
-            bool flag = false;
             long row = 0L;
             int column = 0;
-            flag = Func.GetRowColumn(csvfile, out row, out column);
+            bool flag = Func.GetRowColumn(csvfile, out row, out column);
             if (!flag)
             {
                 return flag;
@@ -3263,11 +3258,10 @@ namespace VMSToolLib
         public int LoadInput(string sx, string sy)
         {
             ColumnArgs newca = new ColumnArgs();
-            int num = 0;
-            num = this.MakeColumnArgs(sx, sy, newca);
-            if (num != 0)
+            int ret = this.MakeColumnArgs(sx, sy, newca);
+            if (ret != 0)
             {
-                return num;
+                return ret;
             }
             int[] pickupIndices = newca.PickupIndices;
             return this.LoadInput(pickupIndices);
@@ -3276,11 +3270,10 @@ namespace VMSToolLib
         public int LoadInputVDT(string sx, string sy)
         {
             ColumnArgs newca = new ColumnArgs();
-            int num = 0;
-            num = this.MakeColumnArgs(sx, sy, newca);
-            if (num != 0)
+            int ret = this.MakeColumnArgs(sx, sy, newca);
+            if (ret != 0)
             {
-                return num;
+                return ret;
             }
             int[] pickupIndices = newca.PickupIndices;
             return this.LoadInputVDT(pickupIndices);
