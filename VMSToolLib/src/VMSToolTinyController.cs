@@ -3290,30 +3290,30 @@ namespace VMSToolLib
         {
             int index = 0;
             int length = 0;
-            int num3 = 0;
-            int num4 = 0;
+            int dotIndex = 0;
+            int coli = 0;
             length = cind.Length;
-            string path = "";
-            string str2 = "";
+            string outCSVName = "";
+            string srcCSVName = "";
             string outFieldDir = Path.Combine(this.nodedir, "VMSSplit");
             string outCSVFile = "";
-            string str5 = "";
+            string srcColName = "";
             string fieldName = "";
             ColumnInfo info = null;
             PrettyJudge judge = new PrettyJudge();
             string vMSUtilType = "";
-            string pat = "";
-            string str10 = "";
+            string maxValue = "";
+            string minValue = "";
             string infile = "";
-            int num7 = 0;
+            int ret = 0;
             string columnInfoFile = Path.Combine(this.nodedir, "ColumnInfo.csv");
-            FileInfo info2 = null;
-            FileInfo info3 = null;
+            FileInfo srcFileInfo = null;
+            FileInfo outFileInfo = null;
             bool flag = false;
             for (index = 0; index < length; index++)
             {
-                num4 = cind[index];
-                if (num4 >= 0)
+                coli = cind[index];
+                if (coli >= 0)
                 {
                     info = this.AnaDataColumns[cind[index]];
                     if (info.VMSUtilType == "Date")
@@ -3331,27 +3331,27 @@ namespace VMSToolLib
                             }
                         }
                     }
-                    path = "input-" + info.ColFileName + ".csv";
-                    outCSVFile = Path.Combine(outFieldDir, path);
+                    outCSVName = "input-" + info.ColFileName + ".csv";
+                    outCSVFile = Path.Combine(outFieldDir, outCSVName);
                     // A derived column with a missing source split file is skipped silently.
                     if (info.Origin != "1")
                     {
                         flag = false;
-                        num7 = 0;
-                        str5 = info.Attr;
-                        str2 = "input-" + Func.FStrEncode(str5) + ".csv";
-                        str10 = Path.Combine(outFieldDir, str2);
-                        info2 = new FileInfo(str10);
-                        info3 = new FileInfo(outCSVFile);
-                        if (!info2.Exists)
+                        ret = 0;
+                        srcColName = info.Attr;
+                        srcCSVName = "input-" + Func.FStrEncode(srcColName) + ".csv";
+                        string srcCSVFile = Path.Combine(outFieldDir, srcCSVName);
+                        srcFileInfo = new FileInfo(srcCSVFile);
+                        outFileInfo = new FileInfo(outCSVFile);
+                        if (!srcFileInfo.Exists)
                         {
                             continue;
                         }
-                        if (!info3.Exists)
+                        if (!outFileInfo.Exists)
                         {
                             flag = true;
                         }
-                        else if (info2.LastWriteTime >= info3.LastWriteTime)
+                        else if (srcFileInfo.LastWriteTime >= outFileInfo.LastWriteTime)
                         {
                             flag = true;
                         }
@@ -3359,14 +3359,14 @@ namespace VMSToolLib
                         {
                             // The sub-field name is the part after the last '.', e.g. "Date.Year"
                             // gives "Year". A name without a dot cannot be derived and is skipped.
-                            num3 = info.ColName.LastIndexOf('.');
-                            if (num3 < 0)
+                            dotIndex = info.ColName.LastIndexOf('.');
+                            if (dotIndex < 0)
                             {
                                 continue;
                             }
-                            fieldName = info.ColName.Substring(num3 + 1);
-                            num7 = VMSToolAPIX.MakeDateSubColumn(this.sys, this.prjdir, this.node, str5, fieldName);
-                            if (num7 != 0)
+                            fieldName = info.ColName.Substring(dotIndex + 1);
+                            ret = VMSToolAPIX.MakeDateSubColumn(this.sys, this.prjdir, this.node, srcColName, fieldName);
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムの作成に失敗しました。(" + fieldName + ")");
                             }
@@ -3377,24 +3377,24 @@ namespace VMSToolLib
                         }
                         if (flag)
                         {
-                            str10 = Path.GetFullPath(outCSVFile);
+                            string fullPath = Path.GetFullPath(outCSVFile);
                             Hashtable ht = new Hashtable();
                             ht["SortName"] = info.SortName;
                             ht["Attr"] = info.Attr;
                             ht["Origin"] = "0";
-                            if (num7 == 0)
+                            if (ret == 0)
                             {
-                                num7 = VMSToolAPIX.Startup1(this.sys, this.prjdir, this.node, str10, ht);
+                                ret = VMSToolAPIX.Startup1(this.sys, this.prjdir, this.node, fullPath, ht);
                             }
-                            if (num7 != 0)
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムの解析に失敗しました。");
                             }
                             // After the external analysis only this column's row is reloaded, and
                             // only when the column count is unchanged, so that the other in-memory
                             // edits are kept.
-                            ParamLoader loader2 = new ParamLoader();
-                            ColumnInfo[] infoArray = (ColumnInfo[])loader2.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
+                            ParamLoader loader = new ParamLoader();
+                            ColumnInfo[] infoArray = (ColumnInfo[])loader.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
                             if ((infoArray != null) && (this.AnaDataColumns.Length == infoArray.Length))
                             {
                                 this.AnaDataColumns[cind[index]] = infoArray[cind[index]];
@@ -3404,28 +3404,28 @@ namespace VMSToolLib
                     if (File.Exists(outCSVFile))
                     {
                         info = this.AnaDataColumns[cind[index]];
-                        pat = info.MaxValue;
-                        str10 = info.MinValue;
+                        maxValue = info.MaxValue;
+                        minValue = info.MinValue;
                         vMSUtilType = info.VMSUtilType;
-                        if (judge.IsPrettyTarget(vMSUtilType, pat, str10))
+                        if (judge.IsPrettyTarget(vMSUtilType, maxValue, minValue))
                         {
                             this.statcheck.SendStatus("ヒストグラムデータ準備中。(時間がかかる場合があります)");
                             bool unhistable = false;
-                            num7 = VMSToolAPIX.MakePrettyInfo(this.sys, this.prjdir, this.node, info.ColName, out unhistable);
-                            if (num7 != 0)
+                            ret = VMSToolAPIX.MakePrettyInfo(this.sys, this.prjdir, this.node, info.ColName, out unhistable);
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムのヒストグラム化に失敗しました。");
                                 continue;
                             }
-                            num7 = VMSToolAPIX.MakePrettyInput(this.sys, this.prjdir, this.node, info.ColName, unhistable);
-                            if (num7 != 0)
+                            ret = VMSToolAPIX.MakePrettyInput(this.sys, this.prjdir, this.node, info.ColName, unhistable);
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("ヒストグラムデータの作成に失敗しました。");
                                 continue;
                             }
                             this.statcheck.SendStatus("ヒストグラムデータ作成しました。");
-                            path = "input-" + info.ColFileName + ".hist.csv";
-                            infile = Path.Combine(outFieldDir, path);
+                            outCSVName = "input-" + info.ColFileName + ".hist.csv";
+                            infile = Path.Combine(outFieldDir, outCSVName);
                             File.Exists(infile);
                         }
                     }
@@ -3442,30 +3442,30 @@ namespace VMSToolLib
         {
             int index = 0;
             int length = 0;
-            int num3 = 0;
-            int num4 = 0;
+            int dotIndex = 0;
+            int coli = 0;
             length = cind.Length;
-            string path = "";
-            string str2 = "";
+            string outVDTName = "";
+            string srcVDTName = "";
             string outFieldDir = Path.Combine(this.nodedir, "VMSSplit");
-            string outCSVFile = "";
-            string str5 = "";
+            string outVDTFile = "";
+            string srcColName = "";
             string fieldName = "";
             ColumnInfo info = null;
             PrettyJudge judge = new PrettyJudge();
             string vMSUtilType = "";
-            string pat = "";
-            string str10 = "";
-            string str11 = "";
-            int num7 = 0;
+            string maxValue = "";
+            string minValue = "";
+            string infile = "";
+            int ret = 0;
             string columnInfoFile = Path.Combine(this.nodedir, "ColumnInfo.csv");
-            FileInfo info2 = null;
-            FileInfo info3 = null;
+            FileInfo srcFileInfo = null;
+            FileInfo outFileInfo = null;
             bool flag = false;
             for (index = 0; index < length; index++)
             {
-                num4 = cind[index];
-                if (num4 >= 0)
+                coli = cind[index];
+                if (coli >= 0)
                 {
                     info = this.AnaDataColumns[cind[index]];
                     if (info.VMSUtilType == "Date")
@@ -3483,51 +3483,51 @@ namespace VMSToolLib
                             }
                         }
                     }
-                    path = "input-" + info.ColFileName + ".vdt";
-                    outCSVFile = Path.Combine(outFieldDir, path);
+                    outVDTName = "input-" + info.ColFileName + ".vdt";
+                    outVDTFile = Path.Combine(outFieldDir, outVDTName);
                     if ((info.VMSUtilType == "IntStrNA") && (info.Version == ""))
                     {
                         Hashtable ht = new Hashtable();
-                        str10 = Path.GetFullPath(outCSVFile);
-                        num7 = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
-                        if (num7 == 0)
+                        string fullPath = Path.GetFullPath(outVDTFile);
+                        ret = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
+                        if (ret == 0)
                         {
-                            ParamLoader loader2 = new ParamLoader();
-                            this.AnaDataColumns = (ColumnInfo[])loader2.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
+                            ParamLoader loader = new ParamLoader();
+                            this.AnaDataColumns = (ColumnInfo[])loader.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
                             info = this.AnaDataColumns[cind[index]];
                         }
                     }
                     if (info.Origin != "1")
                     {
                         flag = false;
-                        num7 = 0;
-                        str5 = info.Attr;
-                        str2 = "input-" + Func.FStrEncode(str5) + ".vdt";
-                        str10 = Path.Combine(outFieldDir, str2);
-                        info2 = new FileInfo(str10);
-                        info3 = new FileInfo(outCSVFile);
-                        if (!info2.Exists)
+                        ret = 0;
+                        srcColName = info.Attr;
+                        srcVDTName = "input-" + Func.FStrEncode(srcColName) + ".vdt";
+                        string srcVDTFile = Path.Combine(outFieldDir, srcVDTName);
+                        srcFileInfo = new FileInfo(srcVDTFile);
+                        outFileInfo = new FileInfo(outVDTFile);
+                        if (!srcFileInfo.Exists)
                         {
                             continue;
                         }
-                        if (!info3.Exists)
+                        if (!outFileInfo.Exists)
                         {
                             flag = true;
                         }
-                        else if (info2.LastWriteTime >= info3.LastWriteTime)
+                        else if (srcFileInfo.LastWriteTime >= outFileInfo.LastWriteTime)
                         {
                             flag = true;
                         }
                         if (flag)
                         {
-                            num3 = info.ColName.LastIndexOf('.');
-                            if (num3 < 0)
+                            dotIndex = info.ColName.LastIndexOf('.');
+                            if (dotIndex < 0)
                             {
                                 continue;
                             }
-                            fieldName = info.ColName.Substring(num3 + 1);
-                            num7 = VMSToolAPIX.MakeDateSubColumn(this.sys, this.prjdir, this.node, str5, fieldName, ".vdt");
-                            if (num7 != 0)
+                            fieldName = info.ColName.Substring(dotIndex + 1);
+                            ret = VMSToolAPIX.MakeDateSubColumn(this.sys, this.prjdir, this.node, srcColName, fieldName, ".vdt");
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムの作成に失敗しました。(" + fieldName + ")");
                             }
@@ -3538,71 +3538,71 @@ namespace VMSToolLib
                         }
                         if (flag)
                         {
-                            str10 = Path.GetFullPath(outCSVFile);
+                            string fullPath = Path.GetFullPath(outVDTFile);
                             Hashtable ht = new Hashtable();
                             ht["SortName"] = info.SortName;
                             ht["Attr"] = info.Attr;
                             ht["Origin"] = "0";
-                            if (num7 == 0)
+                            if (ret == 0)
                             {
-                                num7 = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
+                                ret = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
                             }
-                            if (num7 != 0)
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムの解析に失敗しました。");
                             }
-                            ParamLoader loader3 = new ParamLoader();
-                            ColumnInfo[] infoArray = (ColumnInfo[])loader3.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
+                            ParamLoader loader = new ParamLoader();
+                            ColumnInfo[] infoArray = (ColumnInfo[])loader.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
                             if ((infoArray != null) && (this.AnaDataColumns.Length == infoArray.Length))
                             {
                                 this.AnaDataColumns[cind[index]] = infoArray[cind[index]];
                             }
                         }
                     }
-                    if (File.Exists(outCSVFile))
+                    if (File.Exists(outVDTFile))
                     {
                         info = this.AnaDataColumns[cind[index]];
-                        pat = info.MaxValue;
-                        str10 = info.MinValue;
+                        maxValue = info.MaxValue;
+                        minValue = info.MinValue;
                         vMSUtilType = info.VMSUtilType;
-                        if (judge.IsPrettyTarget(vMSUtilType, pat, str10))
+                        if (judge.IsPrettyTarget(vMSUtilType, maxValue, minValue))
                         {
                             string unhistsuffix = ".hist";
                             bool toUnHist = false;
                             this.statcheck.SendStatus("ヒストグラムデータ準備中。(時間がかかる場合があります)");
-                            num7 = VMSToolAPIX.MakePrettyInfo(this.sys, this.prjdir, this.node, info.ColName, out toUnHist, ".vdt");
-                            if (num7 != 0)
+                            ret = VMSToolAPIX.MakePrettyInfo(this.sys, this.prjdir, this.node, info.ColName, out toUnHist, ".vdt");
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("カラムのヒストグラム化に失敗しました。");
                                 continue;
                             }
-                            num7 = VMSToolAPIX.MakePrettyInput(this.sys, this.prjdir, this.node, info.ColName, toUnHist, ".vdt");
+                            ret = VMSToolAPIX.MakePrettyInput(this.sys, this.prjdir, this.node, info.ColName, toUnHist, ".vdt");
                             // If the histogram input fails, the column is set up again without
                             // histograms and its data-sheet attributes are refreshed. The loop
                             // then moves on to the next column.
-                            if (num7 != 0)
+                            if (ret != 0)
                             {
                                 this.statcheck.SendStatus("ヒストグラムデータの作成に失敗しました。");
                                 Hashtable ht = new Hashtable();
-                                str10 = Path.GetFullPath(outCSVFile);
-                                num7 = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
-                                if (num7 == 0)
+                                string fullPath = Path.GetFullPath(outVDTFile);
+                                ret = VMSToolAPIX.SetupVDT(this.sys, info.ColName, "0", this);
+                                if (ret == 0)
                                 {
-                                    ParamLoader loader4 = new ParamLoader();
-                                    this.AnaDataColumns = (ColumnInfo[])loader4.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
+                                    ParamLoader loader = new ParamLoader();
+                                    this.AnaDataColumns = (ColumnInfo[])loader.LoadCSVParams(columnInfoFile, "VMSToolLib.Param.ColumnInfo");
                                     info = this.AnaDataColumns[cind[index]];
                                     VCUtil.MakeTMSDataSheetAttribute(info);
-                                    pat = info.MaxValue;
-                                    str10 = info.MinValue;
+                                    maxValue = info.MaxValue;
+                                    minValue = info.MinValue;
                                     vMSUtilType = info.VMSUtilType;
                                     unhistsuffix = "";
                                 }
                                 continue;
                             }
                             this.statcheck.SendStatus("ヒストグラムデータ作成しました。");
-                            path = "input-" + info.ColFileName + unhistsuffix + ".vdt";
-                            str11 = Path.Combine(outFieldDir, path);
-                            File.Exists(str11);
+                            outVDTName = "input-" + info.ColFileName + unhistsuffix + ".vdt";
+                            infile = Path.Combine(outFieldDir, outVDTName);
+                            File.Exists(infile);
                         }
                     }
                 }
