@@ -3822,7 +3822,7 @@ namespace VMSToolLib
                     catch (Exception)
                     {
                         ga.fromx = 0;
-                        ga.tox = 0x7fffffff;
+                        ga.tox = Int32.MaxValue;
                     }
                 }
                 if (!flag && ("すべて" != str17))
@@ -3926,7 +3926,7 @@ namespace VMSToolLib
                     catch (Exception)
                     {
                         ga.fromy = 0;
-                        ga.toy = 0x7fffffff;
+                        ga.toy = Int32.MaxValue;
                     }
                 }
                 if (!flag && ("すべて" != str18))
