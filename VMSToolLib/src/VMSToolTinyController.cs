@@ -2335,8 +2335,8 @@ namespace VMSToolLib
         /// <summary>
         /// Writes one numbered file per column (0.txt, 1.txt, …) into the input and graph folders
         /// under outinfodir, plus a list.txt that starts with the count, and alli.csv and allg.csv
-        /// holding every row. The return value reflects only the last list.txt write, because flag2
-        /// is reassigned there.
+        /// holding every row. The return value is false when a per-column file or a list.txt could
+        /// not be written. The alli.csv and allg.csv writes are not checked.
         /// </summary>
         public bool MakeOutColInfo(string inputdir, string graphdir)
         {
