@@ -1875,15 +1875,15 @@ namespace VMSToolLib
             {
                 emergedir = this.sys.VMSToolWorkDirectory + @"\UserSortAttr1.csv";
                 prjemergedir = this.prjdir + @"\UserSortAttr2.csv";
-                SortAttrInfo[] siary = new SortAttrInfo[1];
-                siary[0] = sAInfo;
-                if (CSVParamFunc.UnshiftCSVFile(siary, emergedir, "SortName"))
+                SortAttrInfo[] userSiary = new SortAttrInfo[1];
+                userSiary[0] = sAInfo;
+                if (CSVParamFunc.UnshiftCSVFile(userSiary, emergedir, "SortName"))
                 {
                     num++;
                 }
-                SortAttrInfo[] infoArray2 = new SortAttrInfo[1];
-                infoArray2[0] = sAInfo;
-                if (CSVParamFunc.UnshiftCSVFile(infoArray2, prjemergedir, "SortName"))
+                SortAttrInfo[] prjSiary = new SortAttrInfo[1];
+                prjSiary[0] = sAInfo;
+                if (CSVParamFunc.UnshiftCSVFile(prjSiary, prjemergedir, "SortName"))
                 {
                     num++;
                 }
@@ -1893,15 +1893,15 @@ namespace VMSToolLib
             {
                 emergedir = this.sys.VMSToolWorkDirectory + @"\UserSortAttrInt1.csv";
                 prjemergedir = this.prjdir + @"\UserSortAttrInt2.csv";
-                SortAttrIntInfo[] infoArray3 = new SortAttrIntInfo[1];
-                infoArray3[0] = sAIntInfo;
-                if (CSVParamFunc.UnshiftCSVFile(infoArray3, emergedir, "SortName"))
+                SortAttrIntInfo[] userSiary = new SortAttrIntInfo[1];
+                userSiary[0] = sAIntInfo;
+                if (CSVParamFunc.UnshiftCSVFile(userSiary, emergedir, "SortName"))
                 {
                     num++;
                 }
-                SortAttrIntInfo[] infoArray4 = new SortAttrIntInfo[1];
-                infoArray4[0] = sAIntInfo;
-                if (CSVParamFunc.UnshiftCSVFile(infoArray4, prjemergedir, "SortName"))
+                SortAttrIntInfo[] prjSiary = new SortAttrIntInfo[1];
+                prjSiary[0] = sAIntInfo;
+                if (CSVParamFunc.UnshiftCSVFile(prjSiary, prjemergedir, "SortName"))
                 {
                     num++;
                 }
@@ -2057,15 +2057,15 @@ namespace VMSToolLib
             string prjemergedir = this.prjdir + @"\UserSortAttr2.csv";
             SortAttrInfo[] oldsai = this.SysSortAttr;
             int num = 0;
-            SortAttrInfo[] infoArray2 = new SortAttrInfo[1];
-            infoArray2[0] = sai;
-            if (CSVParamFunc.UnshiftCSVFile(infoArray2, emergedir))
+            SortAttrInfo[] userSiary = new SortAttrInfo[1];
+            userSiary[0] = sai;
+            if (CSVParamFunc.UnshiftCSVFile(userSiary, emergedir))
             {
                 num++;
             }
-            SortAttrInfo[] infoArray3 = new SortAttrInfo[1];
-            infoArray3[0] = sai;
-            if (CSVParamFunc.UnshiftCSVFile(infoArray3, prjemergedir))
+            SortAttrInfo[] prjSiary = new SortAttrInfo[1];
+            prjSiary[0] = sai;
+            if (CSVParamFunc.UnshiftCSVFile(prjSiary, prjemergedir))
             {
                 num++;
             }
@@ -2075,14 +2075,13 @@ namespace VMSToolLib
             }
             if (num != 3)
             {
-                SortAttrInfo[] infoArray = new SortAttrInfo[1];
-                infoArray[0] = sai;
-                this.SysSortAttr = (SortAttrInfo[])CSVParamFunc.ParamAdd(infoArray, oldsai);
+                SortAttrInfo[] siary = new SortAttrInfo[1];
+                siary[0] = sai;
+                this.SysSortAttr = (SortAttrInfo[])CSVParamFunc.ParamAdd(siary, oldsai);
             }
             // An empty or unknown completion range falls back to "Range". Its position in
             // completeranges becomes UsedComplete, e.g. "ALL" gives "2".
             string completerange = sai.SortCompleteRange;
-            int num2 = 0;
             if ((completerange == null) || (completerange == ""))
             {
                 completerange = "Range";
@@ -2091,12 +2090,12 @@ namespace VMSToolLib
             {
                 completerange = "Range";
             }
-            num2 = Array.IndexOf<string>(completeranges, completerange);
+            int completeNum = Array.IndexOf<string>(completeranges, completerange);
             newci.SortName = sai.SortName;
             // A new rule resets the column to sort order 0. The cached result is cleared so that
             // GetSortedColumns searches again.
             newci.UsedSort = "0";
-            newci.UsedComplete = num2.ToString();
+            newci.UsedComplete = completeNum.ToString();
             newci.UserSortEnable = senable;
             this.SortResults[sumi] = null;
             if (num == 3)
@@ -2121,15 +2120,15 @@ namespace VMSToolLib
             string prjemergedir = this.prjdir + @"\UserSortAttrInt2.csv";
             SortAttrIntInfo[] oldsai = this.SysSortAttrInt;
             int num = 0;
-            SortAttrIntInfo[] infoArray2 = new SortAttrIntInfo[1];
-            infoArray2[0] = sai;
-            if (CSVParamFunc.UnshiftCSVFile(infoArray2, emergedir))
+            SortAttrIntInfo[] userSiary = new SortAttrIntInfo[1];
+            userSiary[0] = sai;
+            if (CSVParamFunc.UnshiftCSVFile(userSiary, emergedir))
             {
                 num++;
             }
-            SortAttrIntInfo[] infoArray3 = new SortAttrIntInfo[1];
-            infoArray3[0] = sai;
-            if (CSVParamFunc.UnshiftCSVFile(infoArray3, prjemergedir))
+            SortAttrIntInfo[] prjSiary = new SortAttrIntInfo[1];
+            prjSiary[0] = sai;
+            if (CSVParamFunc.UnshiftCSVFile(prjSiary, prjemergedir))
             {
                 num++;
             }
@@ -2139,12 +2138,11 @@ namespace VMSToolLib
             }
             if (num != 3)
             {
-                SortAttrIntInfo[] infoArray = new SortAttrIntInfo[1];
-                infoArray[0] = sai;
-                this.SysSortAttrInt = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(infoArray, oldsai);
+                SortAttrIntInfo[] siary = new SortAttrIntInfo[1];
+                siary[0] = sai;
+                this.SysSortAttrInt = (SortAttrIntInfo[])CSVParamFunc.ParamAdd(siary, oldsai);
             }
             string completerange = sai.SortCompleteRange;
-            int num2 = 0;
             if ((completerange == null) || (completerange == ""))
             {
                 completerange = "Range";
@@ -2153,9 +2151,9 @@ namespace VMSToolLib
             {
                 completerange = "Range";
             }
-            num2 = Array.IndexOf<string>(completeranges, completerange);
+            int completeNum = Array.IndexOf<string>(completeranges, completerange);
             newci.SortName = sai.SortName;
-            newci.UsedComplete = num2.ToString();
+            newci.UsedComplete = completeNum.ToString();
             this.SortResults[sumi] = null;
             if (num == 3)
             {
