@@ -2338,81 +2338,79 @@ namespace VMSToolLib
         /// </summary>
         public bool MakeOutColInfo(string inputdir, string graphdir)
         {
-            string path = Path.Combine(this.outinfodir, inputdir);
+            string inputPath = Path.Combine(this.outinfodir, inputdir);
             try
             {
-                Directory.CreateDirectory(path);
+                Directory.CreateDirectory(inputPath);
             }
             catch (Exception)
             {
                 return false;
             }
-            string str2 = Path.Combine(this.outinfodir, graphdir);
+            string graphPath = Path.Combine(this.outinfodir, graphdir);
             try
             {
-                Directory.CreateDirectory(str2);
+                Directory.CreateDirectory(graphPath);
             }
             catch (Exception)
             {
                 return false;
             }
-            ArrayList list = new ArrayList();
-            ArrayList list2 = new ArrayList();
-            ArrayList list3 = new ArrayList();
-            ArrayList list4 = new ArrayList();
-            int num = 0;
-            int num2 = 0;
-            int num3 = 0;
+            ArrayList inputFiles = new ArrayList();
+            ArrayList graphFiles = new ArrayList();
+            ArrayList inputOcis = new ArrayList();
+            ArrayList graphOcis = new ArrayList();
+            int fileCount = 0;
             ColumnInfo[] anaDataColumns = this.AnaDataColumns;
-            num = anaDataColumns.Length;
+            int colCount = anaDataColumns.Length;
             bool single = true;
             ColumnInfo ci = null;
-            OutColumnInfo info2 = null;
+            OutColumnInfo oci = null;
             string fileName = "";
             string file = "";
-            bool flag2 = true;
-            for (num2 = 0; num2 < num; num2++)
+            bool result = true;
+            for (int i = 0; i < colCount; i++)
             {
-                ci = anaDataColumns[num2];
-                fileName = num3.ToString() + ".txt";
-                file = Path.Combine(path, fileName);
-                info2 = this.MakeOutColInfoInput(ci, file, single);
-                if (info2 == null)
+                ci = anaDataColumns[i];
+                fileName = fileCount.ToString() + ".txt";
+                file = Path.Combine(inputPath, fileName);
+                oci = this.MakeOutColInfoInput(ci, file, single);
+                if (oci == null)
                 {
-                    flag2 = false;
+                    result = false;
                 }
                 else
                 {
-                    list3.Add(info2);
-                    list.Add(file);
+                    inputOcis.Add(oci);
+                    inputFiles.Add(file);
                 }
-                file = Path.Combine(str2, fileName);
-                info2 = this.MakeOutColInfoGraph(ci, file, single);
-                if (info2 == null)
+                file = Path.Combine(graphPath, fileName);
+                oci = this.MakeOutColInfoGraph(ci, file, single);
+                if (oci == null)
                 {
-                    flag2 = false;
+                    result = false;
                 }
                 else
                 {
-                    list4.Add(info2);
-                    list2.Add(file);
+                    graphOcis.Add(oci);
+                    graphFiles.Add(file);
                 }
-                num3++;
+                fileCount++;
             }
-            list.Insert(0, num3.ToString());
-            list2.Insert(0, num3.ToString());
+            inputFiles.Insert(0, fileCount.ToString());
+            graphFiles.Insert(0, fileCount.ToString());
             fileName = "list.txt";
-            file = Path.Combine(path, fileName);
-            flag2 &= Func.Line2File((string[])list.ToArray(typeof(string)), file);
-            file = Path.Combine(str2, fileName);
-            flag2 &= Func.Line2File((string[])list2.ToArray(typeof(string)), file);
+            file = Path.Combine(inputPath, fileName);
+            result &= Func.Line2File((string[])inputFiles.ToArray(typeof(string)), file);
+            file = Path.Combine(graphPath, fileName);
+            result &= Func.Line2File((string[])graphFiles.ToArray(typeof(string)), file);
             fileName = "alli.csv";
-            file = Path.Combine(path, fileName);
-            CSVParamFunc.WriteCSVFile((OutColumnInfo[])list3.ToArray(typeof(OutColumnInfo)), file);
+            file = Path.Combine(inputPath, fileName);
+            CSVParamFunc.WriteCSVFile((OutColumnInfo[])inputOcis.ToArray(typeof(OutColumnInfo)), file);
             fileName = "allg.csv";
-            file = Path.Combine(str2, fileName);
-            CSVParamFunc.WriteCSVFile((OutColumnInfo[])list4.ToArray(typeof(OutColumnInfo)), file);
-            return flag2;
+            file = Path.Combine(graphPath, fileName);
+            CSVParamFunc.WriteCSVFile((OutColumnInfo[])graphOcis.ToArray(typeof(OutColumnInfo)), file);
+            return result;
         }
 
         protected int ColumnName2Index(string coln)
