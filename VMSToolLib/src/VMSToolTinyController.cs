@@ -3616,138 +3616,134 @@ namespace VMSToolLib
         /// </summary>
         protected int MakeGraphArgs(Hashtable cmdinfo, GraphArgs ga)
         {
-            int num = -1;
-            string matchstr = (string)cmdinfo["GraphType"];
-            if (matchstr == null)
+            string graphType = (string)cmdinfo["GraphType"];
+            if (graphType == null)
             {
-                matchstr = "";
+                graphType = "";
             }
-            if (matchstr == "")
+            if (graphType == "")
             {
-                matchstr = "bar";
+                graphType = "bar";
             }
-            string[] strArray = new string[] { "bar", "line", "pie", "bubble", "scatter", "index" };
-            num = Array.IndexOf<string>(strArray, matchstr);
+            string[] graphTypes = new string[] { "bar", "line", "pie", "bubble", "scatter", "index" };
+            int num = Array.IndexOf<string>(graphTypes, graphType);
             if (num < 0)
             {
                 return 1;
             }
             ga.gi = num;
-            string s = (string)cmdinfo["SumupXHistgram"];
-            if (s == null)
+            string sumupXHistgram = (string)cmdinfo["SumupXHistgram"];
+            if (sumupXHistgram == null)
             {
-                s = "";
+                sumupXHistgram = "";
             }
-            ga.xhist = s == "1";
-            string str3 = (string)cmdinfo["OtherValues"];
-            if (str3 == null)
+            ga.xhist = sumupXHistgram == "1";
+            string otherValues = (string)cmdinfo["OtherValues"];
+            if (otherValues == null)
             {
-                str3 = "";
+                otherValues = "";
             }
-            ga.sonota = str3;
-            string[] strArray2 = new string[] { "なし", "出現項目内", "設定範囲", "左埋め", "右埋め" };
-            string str4 = (string)cmdinfo["CompleteType"];
-            if (str4 == null)
+            ga.sonota = otherValues;
+            string[] completeTypes = new string[] { "なし", "出現項目内", "設定範囲", "左埋め", "右埋め" };
+            string completeType = (string)cmdinfo["CompleteType"];
+            if (completeType == null)
             {
-                str4 = "";
+                completeType = "";
             }
-            num = -1;
-            num = Array.IndexOf<string>(strArray2, str4);
+            num = Array.IndexOf<string>(completeTypes, completeType);
             ga.recommend = num;
-            string[] strArray3 = new string[] { "自動整列", "自動整列(逆)", "文字列(数値)順", "文字列(数値)順(逆)", "多い順", "少ない順" };
-            string str5 = (string)cmdinfo["SortType"];
-            if (str5 == null)
+            string[] sortTypes = new string[] { "自動整列", "自動整列(逆)", "文字列(数値)順", "文字列(数値)順(逆)", "多い順", "少ない順" };
+            string sortType = (string)cmdinfo["SortType"];
+            if (sortType == null)
             {
-                str5 = "";
+                sortType = "";
             }
-            num = -1;
-            num = Array.IndexOf<string>(strArray3, str5);
+            num = Array.IndexOf<string>(sortTypes, sortType);
             ga.sort = num;
             ga.caller = (string)cmdinfo["Caller"];
-            string str6 = (string)cmdinfo["XArrange"];
-            if (str6 == null)
+            string xArrange = (string)cmdinfo["XArrange"];
+            if (xArrange == null)
             {
-                str6 = "";
+                xArrange = "";
             }
-            ga.xkukuri = str6 == "1";
-            string str7 = (string)cmdinfo["XAxis"];
-            if (str7 == null)
+            ga.xkukuri = xArrange == "1";
+            string xAxis = (string)cmdinfo["XAxis"];
+            if (xAxis == null)
             {
-                str7 = "0";
+                xAxis = "0";
             }
             // A non-numeric XAxis falls back to 0.
             try
             {
-                ga.xaxis = int.Parse(str7);
+                ga.xaxis = int.Parse(xAxis);
             }
             catch (Exception)
             {
                 ga.xaxis = 0;
             }
-            string str8 = (string)cmdinfo["Blabel"];
-            if (str8 == null)
+            string blabel = (string)cmdinfo["Blabel"];
+            if (blabel == null)
             {
-                str8 = "";
+                blabel = "";
             }
-            ga.blabel = str8 == "1";
-            string str9 = (string)cmdinfo["StackBarMode"];
-            if (str9 == null)
+            ga.blabel = blabel == "1";
+            string stackBarMode = (string)cmdinfo["StackBarMode"];
+            if (stackBarMode == null)
             {
-                str9 = "";
+                stackBarMode = "";
             }
-            ga.sekisou = str9 == "1";
-            string str10 = (string)cmdinfo["InputChanged"];
-            if (str10 == null)
+            ga.sekisou = stackBarMode == "1";
+            string inputChanged = (string)cmdinfo["InputChanged"];
+            if (inputChanged == null)
             {
-                str10 = "";
+                inputChanged = "";
             }
-            ga.input_changed = str10 == "1";
-            string str11 = (string)cmdinfo["HorizontalBarMode"];
-            if (str11 == null)
+            ga.input_changed = inputChanged == "1";
+            string horizontalBarMode = (string)cmdinfo["HorizontalBarMode"];
+            if (horizontalBarMode == null)
             {
-                str11 = "";
+                horizontalBarMode = "";
             }
-            ga.bar_yoko = str11 == "1";
+            ga.bar_yoko = horizontalBarMode == "1";
             // Forms are tried in order: Top, then at-least, then "p" pattern, then range. The
             // first one that parses sets flag, and the others are then ignored. Plain text other
             // than "すべて" (all) falls through to the catch-all pattern.
-            string pattern = @"^[TtＴｔ]([oOＯｏ][PpｐＰ]|)(?<num>\d+)(?<sonota>,?)$";
-            string str13 = @"^([MmＭｍ]|>=)?(?<num>\d+)(件以上|)(?<sonota>,?)$";
-            string str14 = @"^[pPＰｐ](?<pat>.+[^,])(?<sonota>,?)$";
-            string str15 = @"^[FfＦｆ]?(?<from>\d*)\-(?<to>\d*)(?<sonota>,?)$";
-            string str16 = @"(?<pat>.+[^,])(?<sonota>,?)$";
+            string topPattern = @"^[TtＴｔ]([oOＯｏ][PpｐＰ]|)(?<num>\d+)(?<sonota>,?)$";
+            string atLeastPattern = @"^([MmＭｍ]|>=)?(?<num>\d+)(件以上|)(?<sonota>,?)$";
+            string matchPattern = @"^[pPＰｐ](?<pat>.+[^,])(?<sonota>,?)$";
+            string rangePattern = @"^[FfＦｆ]?(?<from>\d*)\-(?<to>\d*)(?<sonota>,?)$";
+            string anyPattern = @"(?<pat>.+[^,])(?<sonota>,?)$";
             Match match = null;
-            Regex regex = new Regex(pattern);
-            Regex regex2 = new Regex(str13);
-            Regex regex3 = new Regex(str14);
-            Regex regex4 = new Regex(str16);
-            Regex regex5 = new Regex(str15);
-            string str17 = (string)cmdinfo["CountX"];
-            if (str17 == null)
+            Regex topRegex = new Regex(topPattern);
+            Regex atLeastRegex = new Regex(atLeastPattern);
+            Regex matchRegex = new Regex(matchPattern);
+            Regex anyRegex = new Regex(anyPattern);
+            Regex rangeRegex = new Regex(rangePattern);
+            string countX = (string)cmdinfo["CountX"];
+            if (countX == null)
             {
-                str17 = "すべて";
+                countX = "すべて";
             }
-            string str18 = (string)cmdinfo["CountY"];
-            if (str18 == null)
+            string countY = (string)cmdinfo["CountY"];
+            if (countY == null)
             {
-                str18 = "すべて";
+                countY = "すべて";
             }
             bool flag = false;
-            string str19 = "";
-            string str20 = "";
-            string str21 = "";
-            int num2 = 0;
+            string value = "";
+            string toValue = "";
+            string sonota = "";
             try
             {
-                match = regex.Match(str17);
+                match = topRegex.Match(countX);
                 if (match.Success)
                 {
                     ga.ctypex = "Top";
-                    str19 = regex.Replace(str17, "${num}");
-                    str21 = regex.Replace(str17, "${sonota}");
+                    value = topRegex.Replace(countX, "${num}");
+                    sonota = topRegex.Replace(countX, "${sonota}");
                     try
                     {
-                        ga.topx = int.Parse(str19);
+                        ga.topx = int.Parse(value);
                         flag = true;
                     }
                     catch (Exception)
@@ -3755,15 +3751,15 @@ namespace VMSToolLib
                         ga.topx = -1;
                     }
                 }
-                match = regex2.Match(str17);
+                match = atLeastRegex.Match(countX);
                 if (match.Success && !flag)
                 {
                     ga.ctypex = "件以上";
-                    str19 = regex2.Replace(str17, "${num}");
+                    value = atLeastRegex.Replace(countX, "${num}");
                     try
                     {
-                        ga.mtx = int.Parse(str19);
-                        str21 = regex2.Replace(str17, "${sonota}");
+                        ga.mtx = int.Parse(value);
+                        sonota = atLeastRegex.Replace(countX, "${sonota}");
                         flag = true;
                     }
                     catch (Exception)
@@ -3771,47 +3767,47 @@ namespace VMSToolLib
                         ga.mtx = -1;
                     }
                 }
-                match = regex3.Match(str17);
+                match = matchRegex.Match(countX);
                 if (match.Success && !flag)
                 {
                     ga.ctypex = "Match";
-                    str19 = regex3.Replace(str17, "${pat}");
-                    str21 = regex3.Replace(str17, "${sonota}");
-                    ga.matchx = str19;
+                    value = matchRegex.Replace(countX, "${pat}");
+                    sonota = matchRegex.Replace(countX, "${sonota}");
+                    ga.matchx = value;
                     flag = true;
                 }
-                match = regex5.Match(str17);
+                match = rangeRegex.Match(countX);
                 if (match.Success && !flag)
                 {
                     ga.ctypex = "FromTo";
-                    str19 = regex5.Replace(str17, "${from}");
-                    str20 = regex5.Replace(str17, "${to}");
-                    str21 = regex5.Replace(str17, "${sonota}");
-                    if (str19 == null)
+                    value = rangeRegex.Replace(countX, "${from}");
+                    toValue = rangeRegex.Replace(countX, "${to}");
+                    sonota = rangeRegex.Replace(countX, "${sonota}");
+                    if (value == null)
                     {
-                        str19 = "";
+                        value = "";
                     }
-                    if (str20 == null)
+                    if (toValue == null)
                     {
-                        str20 = "";
+                        toValue = "";
                     }
                     try
                     {
-                        if (str19 != "")
+                        if (value != "")
                         {
-                            ga.fromx = int.Parse(str19);
+                            ga.fromx = int.Parse(value);
                         }
-                        if (str20 != "")
+                        if (toValue != "")
                         {
-                            ga.tox = int.Parse(str20);
+                            ga.tox = int.Parse(toValue);
                         }
                         // A reversed range is swapped, e.g. "F8-2" becomes 2–8. A missing end
                         // keeps the value GraphArgs already holds.
                         if (ga.fromx > ga.tox)
                         {
-                            num2 = ga.fromx;
+                            int tmp = ga.fromx;
                             ga.fromx = ga.tox;
-                            ga.tox = num2;
+                            ga.tox = tmp;
                         }
                         flag = true;
                     }
@@ -3821,19 +3817,19 @@ namespace VMSToolLib
                         ga.tox = Int32.MaxValue;
                     }
                 }
-                if (!flag && ("すべて" != str17))
+                if (!flag && ("すべて" != countX))
                 {
-                    match = regex4.Match(str17);
+                    match = anyRegex.Match(countX);
                     if (match.Success && !flag)
                     {
                         ga.ctypex = "Match";
-                        str19 = regex4.Replace(str17, "${pat}");
-                        str21 = regex4.Replace(str17, "${sonota}");
-                        ga.matchx = str19;
+                        value = anyRegex.Replace(countX, "${pat}");
+                        sonota = anyRegex.Replace(countX, "${sonota}");
+                        ga.matchx = value;
                         flag = true;
                     }
                 }
-                if (flag && (str21 != ""))
+                if (flag && (sonota != ""))
                 {
                     ga.otherx = true;
                 }
@@ -3842,18 +3838,18 @@ namespace VMSToolLib
             {
             }
             flag = false;
-            str21 = "";
+            sonota = "";
             try
             {
-                match = regex.Match(str18);
+                match = topRegex.Match(countY);
                 if (match.Success && !flag)
                 {
                     ga.ctypey = "Top";
-                    str19 = regex.Replace(str18, "${num}");
-                    str21 = regex.Replace(str18, "${sonota}");
+                    value = topRegex.Replace(countY, "${num}");
+                    sonota = topRegex.Replace(countY, "${sonota}");
                     try
                     {
-                        ga.topy = int.Parse(str19);
+                        ga.topy = int.Parse(value);
                         flag = true;
                     }
                     catch (Exception)
@@ -3861,15 +3857,15 @@ namespace VMSToolLib
                         ga.topy = -1;
                     }
                 }
-                match = regex2.Match(str18);
+                match = atLeastRegex.Match(countY);
                 if (match.Success && !flag)
                 {
                     ga.ctypey = "件以上";
-                    str19 = regex2.Replace(str18, "${num}");
-                    str21 = regex2.Replace(str18, "${sonota}");
+                    value = atLeastRegex.Replace(countY, "${num}");
+                    sonota = atLeastRegex.Replace(countY, "${sonota}");
                     try
                     {
-                        ga.mty = int.Parse(str19);
+                        ga.mty = int.Parse(value);
                         flag = true;
                     }
                     catch (Exception)
@@ -3877,45 +3873,45 @@ namespace VMSToolLib
                         ga.mty = -1;
                     }
                 }
-                match = regex3.Match(str18);
+                match = matchRegex.Match(countY);
                 if (match.Success && !flag)
                 {
                     ga.ctypey = "Match";
-                    str19 = regex3.Replace(str18, "${pat}");
-                    str21 = regex3.Replace(str18, "${sonota}");
-                    ga.matchy = str19;
+                    value = matchRegex.Replace(countY, "${pat}");
+                    sonota = matchRegex.Replace(countY, "${sonota}");
+                    ga.matchy = value;
                     flag = true;
                 }
-                match = regex5.Match(str18);
+                match = rangeRegex.Match(countY);
                 if (match.Success && !flag)
                 {
                     ga.ctypey = "FromTo";
-                    str19 = regex5.Replace(str18, "${from}");
-                    str20 = regex5.Replace(str18, "${to}");
-                    str21 = regex5.Replace(str18, "${sonota}");
-                    if (str19 == null)
+                    value = rangeRegex.Replace(countY, "${from}");
+                    toValue = rangeRegex.Replace(countY, "${to}");
+                    sonota = rangeRegex.Replace(countY, "${sonota}");
+                    if (value == null)
                     {
-                        str19 = "";
+                        value = "";
                     }
-                    if (str20 == null)
+                    if (toValue == null)
                     {
-                        str20 = "";
+                        toValue = "";
                     }
                     try
                     {
-                        if (str19 != "")
+                        if (value != "")
                         {
-                            ga.fromy = int.Parse(str19);
+                            ga.fromy = int.Parse(value);
                         }
-                        if (str20 != "")
+                        if (toValue != "")
                         {
-                            ga.toy = int.Parse(str20);
+                            ga.toy = int.Parse(toValue);
                         }
                         if (ga.fromy > ga.toy)
                         {
-                            num2 = ga.fromy;
+                            int tmp = ga.fromy;
                             ga.fromy = ga.toy;
-                            ga.toy = num2;
+                            ga.toy = tmp;
                         }
                         flag = true;
                     }
@@ -3925,19 +3921,19 @@ namespace VMSToolLib
                         ga.toy = Int32.MaxValue;
                     }
                 }
-                if (!flag && ("すべて" != str18))
+                if (!flag && ("すべて" != countY))
                 {
-                    match = regex4.Match(str18);
+                    match = anyRegex.Match(countY);
                     if (match.Success && !flag)
                     {
                         ga.ctypey = "Match";
-                        str19 = regex4.Replace(str18, "${pat}");
-                        str21 = regex4.Replace(str18, "${sonota}");
-                        ga.matchy = str19;
+                        value = anyRegex.Replace(countY, "${pat}");
+                        sonota = anyRegex.Replace(countY, "${sonota}");
+                        ga.matchy = value;
                         flag = true;
                     }
                 }
-                if (flag && (str21 != ""))
+                if (flag && (sonota != ""))
                 {
                     ga.othery = true;
                 }
@@ -3945,44 +3941,44 @@ namespace VMSToolLib
             catch (Exception)
             {
             }
-            string str22 = (string)cmdinfo["ModifyInput"];
-            if (str22 == null)
+            string modifyInput = (string)cmdinfo["ModifyInput"];
+            if (modifyInput == null)
             {
-                str22 = "";
+                modifyInput = "";
             }
-            if (str22 == "MakeWithIndex")
+            if (modifyInput == "MakeWithIndex")
             {
                 ga.make_with_index = true;
             }
-            if (str22 == "MakeSameFigure")
+            if (modifyInput == "MakeSameFigure")
             {
                 ga.make_same_figure = true;
             }
-            if (str22 == "MakeNumeric")
+            if (modifyInput == "MakeNumeric")
             {
                 ga.make_numeric = true;
             }
-            string str23 = (string)cmdinfo["MakeInput"];
-            if (str23 == null)
+            string makeInput = (string)cmdinfo["MakeInput"];
+            if (makeInput == null)
             {
-                str23 = "";
+                makeInput = "";
             }
             // MakeInput "0" means off, the same as empty.
-            if (str23 == "0")
+            if (makeInput == "0")
             {
-                str23 = "";
+                makeInput = "";
             }
-            ga.make_input = str23;
-            string str24 = (string)cmdinfo["DataSuffix"];
-            if (str24 == null)
+            ga.make_input = makeInput;
+            string dataSuffix = (string)cmdinfo["DataSuffix"];
+            if (dataSuffix == null)
             {
-                str24 = "";
+                dataSuffix = "";
             }
-            if (str24 == "")
+            if (dataSuffix == "")
             {
-                str24 = "x";
+                dataSuffix = "x";
             }
-            ga.dsuffix = str24;
+            ga.dsuffix = dataSuffix;
             return 0;
         }
 
